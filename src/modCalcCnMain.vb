@@ -1,0 +1,12 @@
+Module modCalcCnMain
+    ''' <summary>
+    ''' Main thread uses a single-threaded COM apartment.
+    ''' </summary>
+    <STAThread>
+    Sub Main(args As String())
+        System.Console.WriteLine("Hello, VB!")
+        Dim a As New clsmtCalc
+        ' Arguments pass through unchanged.
+        a.Main2(args)
+    End Sub
+End Module
