@@ -2993,6 +2993,26 @@ Partial Friend Class clsmtCalc
 		Return True
 	End Function
 	''' <summary>
+	''' Sets rngOut to rngIn over msLine without its leading and trailing blanks (space, tab, CR
+	''' and LF). It returns False when the range holds only blanks; rngOut.nSta then stays at
+	''' rngIn.nSta.
+	''' </summary>
+	Private Function SkipSpace2(rngIn As stRange, ByRef rngOut As stRange) As Boolean
+		Dim sBlank As String = " " & vbTab & vbCrLf
+		rngOut = New stRange(rngIn, msLine)
+		Do While rngOut.IsIn(rngOut.nSta) AndAlso sBlank.IndexOf(msLine.Chars(rngOut.nSta)) >= 0
+			rngOut.nSta += 1
+		Loop
+		If Not rngOut.IsIn(rngOut.nSta) Then
+			rngOut.nSta = rngIn.nSta
+			Return False
+		End If
+		Do While Not rngOut.IsIn(rngOut.nEnd) OrElse sBlank.IndexOf(msLine.Chars(rngOut.nEnd)) >= 0
+			rngOut.nEnd -= 1
+		Loop
+		Return True
+	End Function
+	''' <summary>
 	''' V1 counterpart of Calc_A_Ope_B, reading the operator from sParseData instead of msLine. It
 	''' checks "mod" itself and catches DivideByZeroException.
 	''' </summary>
