@@ -711,20 +711,20 @@ Class clsStringNumber
         Return True
     End Function
     ''' <summary>
-    ''' Detects the text layout from the first 20 characters and hands the whole text to one reader.
+    ''' Detects the text layout from the first 22 characters and hands the whole text to one reader.
     ''' The text must not be empty. An optional '-' may be followed by "0x" or "&amp;h"/"&amp;H" for
     ''' hexadecimal. Commas may separate hex digits every 2, 4, 8 or 16, decimal digits every 3, or
     ''' 9-digit blocks with ",,".
     ''' </summary>
     Friend Function SetStringNum2(ByRef strNumber As String) As Boolean
-        '一先ず最初から最大20Charを取り出して書式を判定する
+        '一先ず最初から最大22Charを取り出して書式を判定する
         Dim strNumberParse As String, nParseLast As Integer
-        If strNumber.Length < 20 Then
+        If strNumber.Length < 22 Then
             strNumberParse = strNumber
             nParseLast = strNumber.Length - 1
         Else
-            strNumberParse = strNumber.Substring(0, 20)
-            nParseLast = 19
+            strNumberParse = strNumber.Substring(0, 22)
+            nParseLast = 21
         End If
         Dim blIsHexFormat As Boolean = False, nParsePos As Integer '最終的数値の解析スタートポインタ
         Dim blMinus As Integer = 0
@@ -748,7 +748,7 @@ Class clsStringNumber
         nBigParseddHexBitOrder = strNumberParse.IndexOf(",", nParsePos)
         If nBigParseddHexBitOrder < 0 Then 'カンマ無し
             If Not blDoubleCF Then
-                ' For text longer than 20 characters with no comma in the window, any a-f makes it
+                ' For text longer than 22 characters with no comma in the window, any a-f makes it
                 ' hexadecimal, and any other non-hex character rejects it.
                 If strNumberParse.Length > (16 + nParsePos) And strNumberParse.Length < strNumber.Length Then
                     Dim eachChr As Char, lng0x9 As Long, blParse As Boolean
@@ -799,7 +799,7 @@ Class clsStringNumber
                 nLeng9_2Chr = 16 : blIsHexFormat = True
             Else
                 Dim nNextBigParsedHexBitOrder As Integer = strNumberParse.IndexOf(",", nCFPos2nd)
-                If nNextBigParsedHexBitOrder < 0 AndAlso (strNumberParse(0) = "-" And blDoubleCF And strNumberParse.Length = 20) Then
+                If nNextBigParsedHexBitOrder < 0 AndAlso (strNumberParse(0) = "-" And blDoubleCF And strNumberParse.Length = 22) Then
                     blTripleCF = False : blNineDigitCF = False
                 Else
                     If nNextBigParsedHexBitOrder < 0 Then

@@ -548,7 +548,7 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("/d, /n, /dmt, /nmt, /x, /xb ......  : result format change.")
 				System.Console.WriteLine("more help, ""help all"" command.")
 				System.Console.WriteLine("")
-			ElseIf sLineLo = "? all" Or sLineLo = "help all" Or sLineLo = "? a" Then
+			ElseIf sLineLo = "? all" Or sLineLo = "help all" Or sLineLo = "? a" Or sLineLo = "help a" Then
 				System.Console.WriteLine("q/exit/end     : exit application.")
 				System.Console.WriteLine("? or help      : Show short help Command.")
 				System.Console.WriteLine("?/help a/all   : Show almost help (this help).")
@@ -3197,7 +3197,7 @@ Partial Friend Class clsmtCalc
 			ElseIf a1(1) = "tab" Then
 				System.Console.WriteLine("tab size is {0} . ", clsIniRW.TabtringCount)
 				Return True
-			ElseIf a1(1) = "saveresult" Then
+			ElseIf a1(1) = "saveresult" Or a1(1) = "resultvalue" Then
 				sTmp = "Now variable ""__result"" "
 				sTmp = sTmp & " to save to ini file is """
 				If mbSaveResultValue = True Then
@@ -3238,7 +3238,7 @@ Partial Friend Class clsmtCalc
 				Return True
 			End If
 
-			If a1(1) = "saveresult" Then
+			If a1(1) = "saveresult" Or a1(1) = "resultvalue" Then
 				If a1(2) = "on" Then
 					Me.mbSaveResultValue = True
 					System.Console.WriteLine("Now swich that saves calculation result variable ""__result"" to ini file is  on . ")
