@@ -1467,10 +1467,10 @@ Partial Friend Class clsmtCalc
 		End If
 
 		Dim nOperatorPos As Integer
-		Dim nPosRead As Integer = rngParse.nSta
-		' A "-" at the start of the range is a sign, so the operator search skips it. "-5+3" then
-		' reads "-5" as the first number.
-		If nPosRead = rngParse.nSta And msLine.Chars(nPosRead) = "-"c Then
+		Dim nPosRead As Integer = rngSkipSta.nSta
+		' A "-" at the start of the range, after any blanks, is a sign, so the operator search
+		' skips it. "-5+3" then reads "-5" as the first number, and so does "x = -5".
+		If msLine.Chars(nPosRead) = "-"c Then
 			nOperatorPos = msLine.IndexOfAny("(){}[]-+*/m^", nPosRead + 1, rngParse.nEnd - nPosRead)
 		Else
 			nOperatorPos = msLine.IndexOfAny("(){}[]-+*/m^", nPosRead, rngParse.nEnd - nPosRead + 1)
