@@ -506,7 +506,7 @@ Partial Friend Class clsmtCalc
 
 			Dim sIn As String = System.Console.ReadLine()
 			If sIn Is Nothing Then
-				Continue Do
+				Exit Do
 			End If
 			If sIn = "" Then
 				Continue Do
@@ -993,7 +993,7 @@ Partial Friend Class clsmtCalc
 			End If
 		Loop
 
-		' Settings are written only when leaving through q, exit or end.
+		' Settings are written only when leaving through q, exit or end, or at the end of input.
 		SaveApp()
 	End Sub
 	''' <summary>
@@ -1587,6 +1587,11 @@ Partial Friend Class clsmtCalc
 					End If
 
 					nOperatorPos = msLine.IndexOfAny("(){}[]-+*/m^", nState, rngParse.nEnd - nState + 1)
+					If nOperatorPos < 0 Then
+						Dim sRest As String = msLine.Substring(nState, rngParse.nEnd - nState + 1).Trim()
+						System.Console.WriteLine("cant recognize string ""{0}"" after (...). > {1} ", sRest, clsFunctionDef.GetFuncName(currentFunc) & sRest)
+						Return False
+					End If
 					If msLine.Chars(nOperatorPos) <> "+" And msLine.Chars(nOperatorPos) <> "-" Then
 						Dim sErr As String = "Program Error!  ParseMultiTerms 2nd number ""+/-"", currentFunc=""{0}"" IndexOfAny next operator nOperator={1} objNum={2}, rngParse.nSta={3}, rngParse.nEnd={4}, Me.msLine=""{5}""."
 						System.Console.WriteLine(sErr, clsFunctionDef.GetFuncName(currentFunc), nOperatorPos, objNum1st.ToString, rngParse.nSta, rngParse.nEnd, msLine)
@@ -2790,7 +2795,7 @@ Partial Friend Class clsmtCalc
 						End If
 
 						If b = True Then
-							stmp = msLine.Substring(nCheckArgs + 1, nPosFactLast - nCheckArgs + 1)
+							stmp = msLine.Substring(nCheckArgs + 1, nPosFactLast - nCheckArgs)
 
 							sNumBracketIn = Nothing
 							GetEndBracketPosWithNum_GetNumberedEndBrackets(stmp, nBracketSta, sNumBracketIn)

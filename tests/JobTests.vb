@@ -10,10 +10,11 @@ Public Class JobTests
 
     <Fact>
     Public Sub Brackets()
-        Dim r() As String = New clsMtCalcRun().Run("4+(1+2+3+4)", "{1+[2*3]}", "1_(2*3)_1", "(_12 1+2 )_12", "12_( 3*3 12_)", "( ]", "1_(2*3)_2", "q")
+        Dim r() As String = New clsMtCalcRun().Run("4+(1+2+3+4)", "{1+[2*3]}", "1_(2*3)_1", "(_12 1+2 )_12", "12_( 3*3 12_)", "( ]", "1_(2*3)_2", "1+(2)x", "q")
         Assert.Equal({"14", "7", "6", "3", "9"}, r.Skip(1).Take(5))
         Assert.StartsWith("un matched bracket From ""("" vs To ""]""", r(6))
         Assert.StartsWith("not found numbered-end-bracket ""1_)""", r(7))
+        Assert.StartsWith("cant recognize string ""x"" after (...).", r(8))
     End Sub
 
     <Fact>
@@ -176,6 +177,7 @@ Public Class JobTests
             Assert.Equal({"4", ""}, objRun.Run("x = 1", "2+2", sWord).Skip(2))
             Assert.False(File.Exists(objRun.IniPath))
         Next
+        Assert.Equal({"4", ""}, New clsMtCalcRun().Run("x = 1", "2+2").Skip(2))
     End Sub
 
     <Fact>
