@@ -691,7 +691,7 @@ Class clsStringNumber
             objStr = other(lngStrLast - nBtCount)
             ' '-' is accepted only as the first character, which is reached after all digits.
             If nBtCount = lngStrLast And objStr = "-"c Then bMinus = -1 : Exit For
-            If Not Char.IsDigit(objStr) Then mstrNum = other : mnMinus = bMinus : Return False
+            If objStr < "0"c Or objStr > "9"c Then mstrNum = other : mnMinus = bMinus : Return False
             lngNum = Convert.ToInt64(objStr) - Convert.ToInt64("0"c)
             ' lng1000000000 is this digit's place value inside its block, from 1 up to 10^8, reset
             ' every nine digits.
@@ -705,7 +705,9 @@ Class clsStringNumber
         Next
         ' The leftmost, possibly short, group becomes the top block.
         If nCtForLng > 0 Then mlstNum.Add(lngNumSub)
-        ' A value of zero is stored as positive.
+        ' Leading zeros leave zero blocks at the top, which are removed. A value of zero is stored
+        ' as positive.
+        CutZeroBlock()
         If IsZero() Then bMinus = 1
         mnMinus = bMinus : mstrNum = other
         Return True
@@ -862,11 +864,11 @@ Class clsStringNumber
         ' lngDigit is 16^nOrder: 256 for 2, 65536 for 4, 4294967296 for 8. For 16 and -1 it is
         ' squared below to 16^16.
         Select Case nOrder
-            Case -1 : lngDigit = 4294967296 : nLogBitOrder16 = strNumber.Length * 120412 : nLogBitOrder16 = nLogBitOrder16 \ 10000
-            Case 2 : lngDigit = 256 : nLogBitOrder16 = strNumber.Length * 120412 * 2 : nLogBitOrder16 = nLogBitOrder16 \ 30000
-            Case 4 : lngDigit = 65536 : nLogBitOrder16 = strNumber.Length * 120412 * 4 : nLogBitOrder16 = nLogBitOrder16 \ 50000
-            Case 8 : lngDigit = 4294967296 : nLogBitOrder16 = strNumber.Length * 120412 * 8 : nLogBitOrder16 = nLogBitOrder16 \ 90000
-            Case 16 : lngDigit = 4294967296 : nLogBitOrder16 = strNumber.Length * 120412 * 16 : nLogBitOrder16 = nLogBitOrder16 \ 170000
+            Case -1 : lngDigit = 4294967296 : nLogBitOrder16 = CLng(strNumber.Length) * 120412 \ 10000
+            Case 2 : lngDigit = 256 : nLogBitOrder16 = CLng(strNumber.Length) * 120412 * 2 \ 30000
+            Case 4 : lngDigit = 65536 : nLogBitOrder16 = CLng(strNumber.Length) * 120412 * 4 \ 50000
+            Case 8 : lngDigit = 4294967296 : nLogBitOrder16 = CLng(strNumber.Length) * 120412 * 8 \ 90000
+            Case 16 : lngDigit = 4294967296 : nLogBitOrder16 = CLng(strNumber.Length) * 120412 * 16 \ 170000
         End Select
         Dim bigDigit As New clsStringNumber(lngDigit)
         If nOrder = -1 Or nOrder = 16 Then bigDigit *= bigDigit
@@ -1355,7 +1357,7 @@ Class clsStringNumber
             End If
         Next
         objTBase.CutZeroBlock()
-        objTBase.Minus = Minus * other.Minus
+        If objTBase.IsZero Then objTBase.Minus = 1 Else objTBase.Minus = Minus * other.Minus
         Return objTBase
     End Function
     ''' <summary>
@@ -1472,10 +1474,13 @@ Optional ByVal sErrMsg4 As String = "")
         ' remainders, so both operands are forced positive for the call. objDivide is the caller's
         ' own object and stays changed until the next step.
         Minus = 1 : objDivide.Minus = 1
-        RetDivideSNum = RetDivideUNum(objDivide)
         ' Signs are restored before the cache copies are taken, so the cache key carries the real
-        ' signs.
-        Minus = nBaseMinus : objDivide.Minus = nDevideMinus
+        ' signs, and also when the division throws.
+        Try
+            RetDivideSNum = RetDivideUNum(objDivide)
+        Finally
+            Minus = nBaseMinus : objDivide.Minus = nDevideMinus
+        End Try
         nTmp = nBaseMinus * nDevideMinus
         If RetDivideSNum.objQuotient.IsZero Then
             RetDivideSNum.objQuotient.Minus = 1
@@ -1510,7 +1515,8 @@ Optional ByVal sErrMsg4 As String = "")
             Else
                 clsPub.ErrMsg(New StackTrace(True), " 割る数がゼロです！Me = " & ToString(), "", "", "")
             End If
-            Exit Function
+            stResult.objQuotient = New clsStringNumber(0) : stResult.objRemainder = Me.Clone()
+            Return stResult
         End If
         ' No long division is needed when the dividend is smaller (quotient 0, remainder the
         ' dividend) or equal (1 remainder 0).
