@@ -83,7 +83,7 @@ Class clsIniRW
             objLoadKey = New clsLoadKey
             Dim strComment As String = Nothing
             Dim strValue As String = Nothing
-            bln = objLoadKey.LoadKey(strSection, strKey, strComment, strValue)
+            bln = objLoadKey.LoadKey(strSection, strKey, strValue, strComment)
             If bln = False Then
                 strValue = Nothing
             End If
@@ -245,6 +245,7 @@ Class clsIniRW
             sw2 = New StreamWriter(clsIniRW.mstrIniFileNameTemp)
         Catch ex As Exception
             clsPub.ErrMsg(New StackTrace(True), " can't open file """ & clsIniRW.mstrIniFileNameTemp & """. ", "", "", "")
+            sr.Close()
             Return False
         End Try
 
@@ -357,6 +358,7 @@ Class clsIniRW
                                 ' 1つのキーに対して複数行の時
                                 Dim blFoundEOF As Boolean = False
                                 Dim nMultiLCnt As Integer = 1
+                                If nComp2 < 0 Then sw2.WriteLine(sLine)
                                 While True
                                     sLine = sr.ReadLine
                                     If sLine Is Nothing Then
@@ -372,7 +374,7 @@ Class clsIniRW
                                         End If
                                         Exit While
                                     End If
-                                    nMultiLCnt += 1
+                                    If nComp2 < 0 Then sw2.WriteLine(sLine)
                                 End While
                                 If blFoundEOF Then
                                     Exit While
@@ -381,6 +383,7 @@ Class clsIniRW
                                     Continue While
                                 End If
                             ElseIf nComp2 <> 0 Then
+                                sw2.WriteLine(sLine)
                                 sLine = sr.ReadLine
                                 If sLine IsNot Nothing Then
                                     sLineTrim = sLine.Trim(" "c)
@@ -391,13 +394,13 @@ Class clsIniRW
                             End If
                         End If
 
-                        sCompKeyLoad = sLine.Substring(0, n1LoadFirstEqual).Trim(" "c)
+                        If nComp2 <> 0 Then sCompKeyLoad = sLine.Substring(0, n1LoadFirstEqual).Trim(" "c)
                         While True
                             sw2.WriteLine("{0}=""{1}""", lstKeys(i4), lstValues(i4))
                             i4 += 1
                             If i4 < lstKeys.Count Then
                                 sCompKeyStock = lstKeys(i4)
-                                If sCompKeyLoad.CompareTo(sCompKeyStock) >= 0 Then
+                                If sCompKeyLoad.CompareTo(sCompKeyStock) > 0 Then
                                     Continue While
                                 End If
                             End If
@@ -406,10 +409,11 @@ Class clsIniRW
                         If i4 < lstKeys.Count AndAlso sLine.StartsWith(lstKeys(i4) & "=") Then
                             sw2.WriteLine("{0}=""{1}""", lstKeys(i4), lstValues(i4))
                             i4 += 1
-                        Else
+                        ElseIf nComp2 <> 0 Then
                             sw2.WriteLine(sLine)
                         End If
                         sLine = sr.ReadLine
+                        If sLine IsNot Nothing Then sLineTrim = sLine.Trim(" "c)
                     End If
                 End While
 
@@ -437,12 +441,13 @@ Class clsIniRW
         sr = Nothing
         sw2 = Nothing
         ' The original is deleted before the temporary file takes its name. A failure here is
-        ' reported, but the function still returns True.
+        ' reported and returns False.
         Try
             File.Delete(clsIniRW.mstrIniFileName)
             File.Move(clsIniRW.mstrIniFileNameTemp, clsIniRW.mstrIniFileName)
         Catch ex As Exception
             clsPub.ErrMsg(New StackTrace(True), " 削除or上書きできない！ 移動元ファイル名 = " & clsIniRW.mstrIniFileNameTemp, " 移動先ファイル名 = " & clsIniRW.mstrIniFileName, "", "")
+            Return False
         End Try
         Return True
     End Function
@@ -495,10 +500,10 @@ Class clsIniRW
     ''' <summary>
     ''' Only the text True, in any case, reads as True. Any other text reads as False.
     ''' </summary>
-    Public Shared Property IniKey_Boolean(ByVal strSection As String, ByVal strKey As Boolean) As Boolean
+    Public Shared Property IniKey_Boolean(ByVal strSection As String, ByVal strKey As String) As Boolean
         Get
             Dim strValue As String = IniKey(strSection, strKey)
-            If strValue.ToLower = Boolean.TrueString.ToLower Then
+            If strValue IsNot Nothing AndAlso strValue.ToLower = Boolean.TrueString.ToLower Then
                 Return True
             End If
             Return False
@@ -1829,7 +1834,7 @@ Class clsIniRW
         Friend Function UpdateIniKeys(ByVal sSectionName As String, ByVal lstKeys As List(Of String), ByVal lstValues As List(Of String)) As Boolean
             ' AddSectionData may rewrite the caller's value lists in place when values need
             ' wrapping.
-            Me.AddSectionData(sSectionName, lstKeys, lstValues, False)
+            If Not Me.AddSectionData(sSectionName, lstKeys, lstValues, False) Then Return False
             Dim blRet As Boolean = MyBase.SaveSection()
             Return blRet
         End Function
@@ -1843,6 +1848,8 @@ Class clsIniRW
                 Dim reSkpMulEnd As RET_SaveSection_UpdateKeys_SkipMutiLineEnd = Me.SaveSection_UpdateKeys_SkipMutiLineEnd(True, True, dmy)
                 If reSkpMulEnd = RET_SaveSection_UpdateKeys_SkipMutiLineEnd.FINDEOF_DURING_MUTILINE_READING Then
                     Return RET_SaveSection_UpdateKeys_Compare_ReadKeySmall.IN_MULTILINE_READLINE_IS_SUDDENLY_EOF
+                ElseIf reSkpMulEnd = RET_SaveSection_UpdateKeys_SkipMutiLineEnd.SKIPPED_MUTILINE Then
+                    Return RET_SaveSection_UpdateKeys_Compare_ReadKeySmall.READKEY_MULTILINE_SKIPPED
                 End If
             End If
             msw.WriteLine(Me.msLine)
@@ -2052,9 +2059,7 @@ Class clsIniRW
         Inherits clsSaveSection_LoadSection
         Private msLoadKey As String
         Friend Function LoadKey(ByVal sSectionName As String, ByVal sLoadedKey As String, ByRef sLoadedValue As String, ByRef sLoadedValueRaw As String) As Boolean
-            Dim lstKeys As New List(Of String)(0)
-            Dim lstValues As New List(Of String)(0)
-            Me.AddSectionData(sSectionName, lstKeys, lstValues, False)
+            Me.AddLoadSectionNameToLoad(sSectionName)
             Me.msLoadKey = sLoadedKey
             Dim bln As Boolean = MyBase.SaveSection
             If bln Then

@@ -137,6 +137,12 @@ Public Class JobTests
         r = objRun.Run("save linecharcount", "save tab", "save resultvalue", "save", "q")
         Assert.Equal({"one line character max count is 60 .", "tab size is 4 .", "Now variable ""__result""  to save to ini file is ""on"" .",
                       "Now save switch is ""on""."}, r.Skip(1).Take(4))
+        Dim lstIni As List(Of String) = File.ReadAllLines(objRun.IniPath).ToList()
+        lstIni.InsertRange(2, {"a_note=""first", vbTab & vbTab & "second"""})
+        File.WriteAllLines(objRun.IniPath, lstIni)
+        objRun.Run("save tab 5", "q")
+        Assert.Equal({"[ application global ]", "1LineCharacterCount=""60""", "a_note=""first", vbTab & vbTab & "second""", "pertmit_iniSave=""True""",
+                      "Save_ResultValue_WhenQuit=""True""", "TabCharacterCount=""5"""}, File.ReadAllLines(objRun.IniPath).Take(7))
     End Sub
 
     <Fact>
