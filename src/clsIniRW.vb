@@ -81,9 +81,9 @@ Class clsIniRW
             Dim bln As Boolean
             Dim objLoadKey As clsLoadKey
             objLoadKey = New clsLoadKey
-            Dim strComment As String = Nothing
+            Dim strValueRaw As String = Nothing
             Dim strValue As String = Nothing
-            bln = objLoadKey.LoadKey(strSection, strKey, strValue, strComment)
+            bln = objLoadKey.LoadKey(strSection, strKey, strValue, strValueRaw)
             If bln = False Then
                 strValue = Nothing
             End If
@@ -357,7 +357,6 @@ Class clsIniRW
                             If sLineTrim.Chars(sLineTrim.Length - 1) <> """" Then
                                 ' 1つのキーに対して複数行の時
                                 Dim blFoundEOF As Boolean = False
-                                Dim nMultiLCnt As Integer = 1
                                 If nComp2 < 0 Then sw2.WriteLine(sLine)
                                 While True
                                     sLine = sr.ReadLine
@@ -368,10 +367,6 @@ Class clsIniRW
                                     sLineTrim = sLine.Trim(" "c)
                                     Dim nHasDQ As Integer = sLineTrim.IndexOf("""")
                                     If nHasDQ = sLine.Length - 1 Then
-                                        nMultiLCnt -= 1
-                                        If nMultiLCnt <> 0 Then
-                                            Continue While
-                                        End If
                                         Exit While
                                     End If
                                     If nComp2 < 0 Then sw2.WriteLine(sLine)
