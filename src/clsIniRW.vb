@@ -21,12 +21,12 @@ Class clsIniRW
     ''' Step used by GetTabSpaceStr, and the fallback gap before a re-attached comment. &amp;H6 is
     ''' 6.
     ''' </summary>
-    Private Shared mnTabtringCount As Integer = &H6
+    Private Shared mnTabStringCount As Integer = &H6
     ''' <summary>
     ''' While this is False, both save paths and the loaders return False at once. Reads through
     ''' IniKey therefore yield Nothing.
     ''' </summary>
-    Friend Shared Property WritePermmtied() As Boolean
+    Friend Shared Property WritePermitted() As Boolean
         Get
             Return clsIniRW.mblWriteExecute
         End Get
@@ -56,13 +56,13 @@ Class clsIniRW
         End Set
     End Property
 
-    Friend Shared Property TabtringCount() As Integer
+    Friend Shared Property TabStringCount() As Integer
         Get
-            Return clsIniRW.mnTabtringCount
+            Return clsIniRW.mnTabStringCount
         End Get
 
         Set(ByVal Value As Integer)
-            clsIniRW.mnTabtringCount = Value
+            clsIniRW.mnTabStringCount = Value
         End Set
     End Property
 
@@ -1145,7 +1145,7 @@ Class clsIniRW
                     ' Example: the new line ab="x" is 6 long, and the closing line <tab><tab>yz"
                     ' ;c gives nEqu 0 and comment column 7. That is 7 - 6 + 1 = 2 spaces, giving
                     ' ab="x"  ;c. When nMalt reaches the column, the gap is
-                    ' GetTabSpaceStr(TabtringCount), which is one space with the value 6.
+                    ' GetTabSpaceStr(TabStringCount), which is one space with the value 6.
                     Dim sData_dosTopBlank As String
                     Dim nEqu As Integer
                     Dim nMalt As Integer
@@ -1163,7 +1163,7 @@ Class clsIniRW
 
                     Dim iTabAddSpaceCount As Integer
                     If nMalt >= nPosMLAsk Then
-                        iTabAddSpaceCount = clsIniRW.TabtringCount
+                        iTabAddSpaceCount = clsIniRW.TabStringCount
                     Else
                         iTabAddSpaceCount = nPosMLAsk - nMalt + 1
                     End If
@@ -1179,7 +1179,7 @@ Class clsIniRW
                 ' Example: old ab="xyz"  ;c has column 8 and new ab="x" is 6 long, so 2 spaces
                 ' give ab="x"  ;c. A new line of 8 or more gets no gap.
                 If HLenPn2 < 0 Then
-                    nPosComment = clsIniRW.TabtringCount
+                    nPosComment = clsIniRW.TabStringCount
                 End If
 
                 Dim sSpace As String
@@ -1219,15 +1219,15 @@ Class clsIniRW
         End Function
 
         ''' <summary>
-        ''' Below TabtringCount the result is that many spaces. From TabtringCount up it is n \ 6
+        ''' Below TabStringCount the result is that many spaces. From TabStringCount up it is n \ 6
         ''' plus n Mod 6 spaces, so 6 gives 1 space and 14 gives 4.
         ''' </summary>
         Private Function GetTabSpaceStr(ByVal nSpaceCount As Integer) As String
             Dim sAddSpace As String
-            If nSpaceCount < clsIniRW.TabtringCount Then
+            If nSpaceCount < clsIniRW.TabStringCount Then
                 sAddSpace = New String(" "c, nSpaceCount)
             Else
-                sAddSpace = New String(" "c, nSpaceCount \ clsIniRW.TabtringCount) & New String(" "c, nSpaceCount Mod clsIniRW.TabtringCount)
+                sAddSpace = New String(" "c, nSpaceCount \ clsIniRW.TabStringCount) & New String(" "c, nSpaceCount Mod clsIniRW.TabStringCount)
             End If
             Return sAddSpace
         End Function
@@ -1860,7 +1860,7 @@ Class clsIniRW
 
     ''' <summary>
     ''' Reuses the save walk to collect keys. Nothing is written and no temporary file is made. A
-    ''' missing INI file still counts as success, with nothing loaded. WritePermmtied must be True,
+    ''' missing INI file still counts as success, with nothing loaded. WritePermitted must be True,
     ''' or the walk returns False.
     ''' </summary>
     Friend Class clsSaveSection_LoadSection

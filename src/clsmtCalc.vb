@@ -3175,7 +3175,7 @@ Partial Friend Class clsmtCalc
 		Dim a1() As String = sLineLo.Trim(CChar(" ")).Split(New Char() {" "c, ControlChars.Tab}, 3, System.StringSplitOptions.RemoveEmptyEntries)
 
 		If a1.Length = 1 Then
-			If clsIniRW.WritePermmtied = True Then
+			If clsIniRW.WritePermitted = True Then
 				System.Console.WriteLine("Now save switch is ""on"". ")
 				Return True
 			Else
@@ -3185,11 +3185,11 @@ Partial Friend Class clsmtCalc
 		End If
 		If a1.Length = 2 Then
 			If a1(1) = "on" Then
-				clsIniRW.WritePermmtied = True
+				clsIniRW.WritePermitted = True
 				System.Console.WriteLine("save switch is to ""on"". save to .ini are not passed.")
 				Return True
 			ElseIf a1(1) = "off" Then
-				clsIniRW.WritePermmtied = False
+				clsIniRW.WritePermitted = False
 				System.Console.WriteLine("save switch is to ""off"". any save to .ini are not blocked.")
 				Return True
 			ElseIf a1(1) = "reset" Or a1(1) = "r" Then
@@ -3200,7 +3200,7 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("one line character max count is {0} . ", clsIniRW.LineStringCount)
 				Return True
 			ElseIf a1(1) = "tab" Then
-				System.Console.WriteLine("tab size is {0} . ", clsIniRW.TabtringCount)
+				System.Console.WriteLine("tab size is {0} . ", clsIniRW.TabStringCount)
 				Return True
 			ElseIf a1(1) = "saveresult" Or a1(1) = "resultvalue" Then
 				sTmp = "Now variable ""__result"" "
@@ -3237,9 +3237,9 @@ Partial Friend Class clsmtCalc
 					System.Console.WriteLine("unrecognized number ""{0}"" for tab size . ", a1(2))
 					Return True
 				End If
-				n = clsIniRW.TabtringCount
-				clsIniRW.TabtringCount = nValue
-				System.Console.WriteLine("new  tab size is {0}. Old value was {1}. ", clsIniRW.TabtringCount, n)
+				n = clsIniRW.TabStringCount
+				clsIniRW.TabStringCount = nValue
+				System.Console.WriteLine("new  tab size is {0}. Old value was {1}. ", clsIniRW.TabStringCount, n)
 				Return True
 			End If
 
@@ -3263,7 +3263,7 @@ Partial Friend Class clsmtCalc
 			System.Console.WriteLine("unknown args .")
 			Return False
 		End If
-		If clsIniRW.WritePermmtied = False Then
+		If clsIniRW.WritePermitted = False Then
 			System.Console.WriteLine("Now Save If not permitted. Use ""save on"" command if you want save.")
 			Return False
 		End If
@@ -3568,7 +3568,7 @@ Partial Friend Class clsmtCalc
 
 		' The defaults are set first, so if the file or key is missing, saving stays off and
 		' "__result" is not saved.
-		clsIniRW.WritePermmtied = False
+		clsIniRW.WritePermitted = False
 		mbSaveResultValue = False
 
 		Dim n As Boolean
@@ -3590,9 +3590,9 @@ Partial Friend Class clsmtCalc
 			Return
 		End If
 		' Boolean.TryParse reads the "True"/"False" text written by SaveAppDatasWhenEnd.
-		b = Boolean.TryParse(sTmp, clsIniRW.WritePermmtied)
+		b = Boolean.TryParse(sTmp, clsIniRW.WritePermitted)
 		If b = False Then
-			clsIniRW.WritePermmtied = False
+			clsIniRW.WritePermitted = False
 		End If
 
 
@@ -3627,7 +3627,7 @@ Partial Friend Class clsmtCalc
 					Case INI_KEY_TAB_CHRCOUNT
 						b = Integer.TryParse(sTmp, nI1)
 						If b = True Then
-							clsIniRW.TabtringCount = nI1
+							clsIniRW.TabStringCount = nI1
 						End If
 					Case INI_KEY_SAVERESULT
 						b = Boolean.TryParse(sTmp, nI3)
@@ -3650,7 +3650,7 @@ Partial Friend Class clsmtCalc
 	''' </summary>
 	Private Sub SaveAppDatasWhenEnd()
 		Dim n As Boolean
-		If clsIniRW.WritePermmtied = False Then
+		If clsIniRW.WritePermitted = False Then
 			Return
 		End If
 
@@ -3658,11 +3658,11 @@ Partial Friend Class clsmtCalc
 		Dim lstKey As New List(Of String)(4)
 		Dim lstValue As New List(Of String)(4)
 		lstKey.Add(INI_KEY_SAVEINI)
-		lstValue.Add(clsIniRW.WritePermmtied.ToString)
+		lstValue.Add(clsIniRW.WritePermitted.ToString)
 		lstKey.Add(INI_KEY_1LINE_CHRCOUNT)
 		lstValue.Add(clsIniRW.LineStringCount.ToString)
 		lstKey.Add(INI_KEY_TAB_CHRCOUNT)
-		lstValue.Add(clsIniRW.TabtringCount.ToString)
+		lstValue.Add(clsIniRW.TabStringCount.ToString)
 		lstKey.Add(INI_KEY_SAVERESULT)
 		lstValue.Add(Me.mbSaveResultValue.ToString)
 
