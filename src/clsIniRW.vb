@@ -13,15 +13,13 @@ Class clsIniRW
     Private Shared marSecOrder() As String
     Private Shared mblWriteExecute As Boolean
     ''' <summary>
-    ''' Line width for wrapping values. &amp;H50 is 80 characters, counting the two tabs that start
-    ''' each continuation line.
+    ''' Line width for wrapping values, counting the two tabs that start each continuation line.
     ''' </summary>
-    Private Shared mn1LineStringCount As Integer = &H50
+    Private Shared mn1LineStringCount As Integer = 80
     ''' <summary>
-    ''' Step used by GetTabSpaceStr, and the fallback gap before a re-attached comment. &amp;H6 is
-    ''' 6.
+    ''' Step used by GetTabSpaceStr, and the fallback gap before a re-attached comment.
     ''' </summary>
-    Private Shared mnTabStringCount As Integer = &H6
+    Private Shared mnTabStringCount As Integer = 6
     ''' <summary>
     ''' While this is False, both save paths and the loaders return False at once. Reads through
     ''' IniKey therefore yield Nothing.
@@ -65,11 +63,6 @@ Class clsIniRW
             clsIniRW.mnTabStringCount = Value
         End Set
     End Property
-
-
-    Public Sub New()
-        MyBase.New
-    End Sub
 
 
     ''' <summary>
@@ -260,7 +253,7 @@ Class clsIniRW
                 sw2.WriteLine(sLine)
                 Exit While
             End If
-            If [String].Compare(sLine, strSection) > 0 Then
+            If String.Compare(sLine, strSection) > 0 Then
                 ' 指定されたセクションがファイル内に無い時、この行の前に書く
                 blFindNext = True
 
@@ -303,9 +296,9 @@ Class clsIniRW
                     sLine = sr.ReadLine
                 End While
             Else
-                ' lstKeys must be in ascending CompareTo order for this merge. i4 counts how many
+                ' lstKeys must be in ascending CompareTo order for this merge. nKeyNo counts how many
                 ' of them have been written.
-                Dim i4 As Integer = 0
+                Dim nKeyNo As Integer = 0
                 sLine = sr.ReadLine
                 Dim sLineTrim As String
                 If sLine IsNot Nothing Then
@@ -322,26 +315,26 @@ Class clsIniRW
 
                     ' keys が無い、または keys 要素をすべて出力した時、
                     ' Trueとなる。
-                    Dim HasKeysStock As Boolean = False
+                    Dim blCopyLine As Boolean = False
                     If lstKeys.Count = 0 Then
-                        HasKeysStock = True
-                    ElseIf i4 >= lstKeys.Count Then
-                        HasKeysStock = True
+                        blCopyLine = True
+                    ElseIf nKeyNo >= lstKeys.Count Then
+                        blCopyLine = True
                     End If
 
-                    Dim n1LoadFirstEqual As Integer
-                    If Not HasKeysStock Then
+                    Dim nPosLoadEqual As Integer
+                    If Not blCopyLine Then
                         ' A line counts as a key only if "=" comes before any quote. Other lines,
                         ' and every line once all keys are written, are copied unchanged.
-                        n1LoadFirstEqual = sLine.IndexOfAny("=""".ToCharArray)
-                        If n1LoadFirstEqual < 0 Then
-                            HasKeysStock = True
-                        ElseIf sLine.Chars(n1LoadFirstEqual) <> "="c Then
-                            n1LoadFirstEqual = -1
-                            HasKeysStock = True
+                        nPosLoadEqual = sLine.IndexOfAny("=""".ToCharArray)
+                        If nPosLoadEqual < 0 Then
+                            blCopyLine = True
+                        ElseIf sLine.Chars(nPosLoadEqual) <> "="c Then
+                            nPosLoadEqual = -1
+                            blCopyLine = True
                         End If
                     End If
-                    If HasKeysStock Then
+                    If blCopyLine Then
                         sw2.WriteLine(sLine)
                         sLine = sr.ReadLine
                         If sLine IsNot Nothing Then
@@ -350,8 +343,8 @@ Class clsIniRW
                             sLineTrim = Nothing
                         End If
                     Else
-                        Dim sCompKeyLoad As String = sLineTrim.Substring(0, n1LoadFirstEqual).Trim(" "c)
-                        Dim sCompKeyStock As String = lstKeys(i4)
+                        Dim sCompKeyLoad As String = sLineTrim.Substring(0, nPosLoadEqual).Trim(" "c)
+                        Dim sCompKeyStock As String = lstKeys(nKeyNo)
                         Dim nComp2 As Integer = sCompKeyLoad.CompareTo(sCompKeyStock)
                         If nComp2 <= 0 Then
                             If sLineTrim.Chars(sLineTrim.Length - 1) <> """" Then
@@ -389,21 +382,21 @@ Class clsIniRW
                             End If
                         End If
 
-                        If nComp2 <> 0 Then sCompKeyLoad = sLine.Substring(0, n1LoadFirstEqual).Trim(" "c)
+                        If nComp2 <> 0 Then sCompKeyLoad = sLine.Substring(0, nPosLoadEqual).Trim(" "c)
                         While True
-                            sw2.WriteLine("{0}=""{1}""", lstKeys(i4), lstValues(i4))
-                            i4 += 1
-                            If i4 < lstKeys.Count Then
-                                sCompKeyStock = lstKeys(i4)
+                            sw2.WriteLine("{0}=""{1}""", lstKeys(nKeyNo), lstValues(nKeyNo))
+                            nKeyNo += 1
+                            If nKeyNo < lstKeys.Count Then
+                                sCompKeyStock = lstKeys(nKeyNo)
                                 If sCompKeyLoad.CompareTo(sCompKeyStock) > 0 Then
                                     Continue While
                                 End If
                             End If
                             Exit While
                         End While
-                        If i4 < lstKeys.Count AndAlso sLine.StartsWith(lstKeys(i4) & "=") Then
-                            sw2.WriteLine("{0}=""{1}""", lstKeys(i4), lstValues(i4))
-                            i4 += 1
+                        If nKeyNo < lstKeys.Count AndAlso sLine.StartsWith(lstKeys(nKeyNo) & "=") Then
+                            sw2.WriteLine("{0}=""{1}""", lstKeys(nKeyNo), lstValues(nKeyNo))
+                            nKeyNo += 1
                         ElseIf nComp2 <> 0 Then
                             sw2.WriteLine(sLine)
                         End If
@@ -415,7 +408,7 @@ Class clsIniRW
                 ' まだ書いていない keys を書いてから、残りの行を書く
                 If lstKeys.Count > 0 Then
                     Dim i1 As Integer
-                    For i1 = i4 To lstKeys.Count - 1
+                    For i1 = nKeyNo To lstKeys.Count - 1
                         sw2.WriteLine("{0}=""{1}""", lstKeys(i1), lstValues(i1))
                     Next
                 End If
@@ -504,7 +497,7 @@ Class clsIniRW
             Return False
         End Get
         Set(ByVal value As Boolean)
-            Dim strValue As Boolean
+            Dim strValue As String
             If value Then
                 strValue = Boolean.TrueString
             Else
@@ -595,9 +588,7 @@ Class clsIniRW
                     Next
                 End If
             End If
-            Dim bln As Boolean
-            bln = objSecData.SortByKeys
-            If Not bln Then
+            If Not objSecData.SortByKeys Then
                 Return False
             End If
             If Me.mobjSecDataComparer Is Nothing Then
@@ -623,9 +614,7 @@ Class clsIniRW
             ' With no file yet, the sections are written fresh by CreateNewIni. The load
             ' subclasses make that a no-op that succeeds.
             If File.Exists(clsIniRW.mstrIniFileName) = False Then
-                Dim bln As Boolean
-                bln = Me.CreateNewIni
-                Return bln
+                Return Me.CreateNewIni
             End If
             If Me.mlstSecDatas Is Nothing Then
                 Console.WriteLine("Program Error!  {0}.clsSaveSection : SaveSection : Me.mlstSecDatas is Nothing. ", Me.ToString)
@@ -635,9 +624,7 @@ Class clsIniRW
                 Console.WriteLine("Program Error!  {0}.clsSaveSection : SaveSection : Me.mlstSecDatas.Count is 0. ", Me.ToString)
                 Return False
             End If
-            Dim bln2 As Boolean
-            bln2 = Me.SetupRW
-            If bln2 = False Then
+            If Not Me.SetupRW Then
                 Me.EndsRW(True)
                 Return False
             End If
@@ -667,9 +654,9 @@ Class clsIniRW
                         Me.ReadLine()
                         Continue While
                     End If
-                    Dim sComl As String = Me.msLineTrim.Substring(1, Me.msLineTrim.Length - 2)
+                    Dim sInBrackets As String = Me.msLineTrim.Substring(1, Me.msLineTrim.Length - 2)
                     Dim nComp As Integer
-                    Dim sSecNameComp As String = sComl.Trim(" "c)
+                    Dim sSecNameComp As String = sInBrackets.Trim(" "c)
                     ' Names are compared after trimming spaces inside the brackets, so "[View]"
                     ' and "[ View ]" both match.
                     If sSecNameComp = objSecData.SecNameRaw Then
@@ -680,27 +667,22 @@ Class clsIniRW
                         Dim retKeyupd As clsSaveSection.RET_SaveSection_UpdateKeys = Me.SaveSection_UpdateKeys
                         Select Case retKeyupd
                             Case clsSaveSection.RET_SaveSection_UpdateKeys.PRESERVE_AND_FILEEOF_ALLSECCOPIED
-                                Dim blEnds As Boolean = Me.EndsRW()
-                                Return blEnds
+                                Return Me.EndsRW()
                             Case clsSaveSection.RET_SaveSection_UpdateKeys.PRESERVE_SECINC_EXIT_ALLINPUT_COPIED
-                                Dim blEnds As Boolean = Me.EndsRW()
-                                Return blEnds
+                                Return Me.EndsRW()
                             Case clsSaveSection.RET_SaveSection_UpdateKeys.PRESERVE_FIND_NEXTSEC
                                 objSecData = Me.mlstSecDatas.Item(Me.mnCurrentSecIndex)
                             Case clsSaveSection.RET_SaveSection_UpdateKeys.FOUND_NEXTSEC_AND_SAVED_CURRENT_RESTKEYS_AND_ALLSEC_WROUTE
-                                Dim blEnds As Boolean = Me.EndsRW()
-                                Return blEnds
+                                Return Me.EndsRW()
                             Case clsSaveSection.RET_SaveSection_UpdateKeys.FOUND_NEXTSEC_AND_SAVED_CURRENT_RESTKEYS
                                 objSecData = Me.mlstSecDatas.Item(Me.mnCurrentSecIndex)
                             Case clsSaveSection.RET_SaveSection_UpdateKeys.READLINE_IS_EOF_ALLKEYS_AND_SECS_WROUTE
-                                Dim blEnds As Boolean = Me.EndsRW()
-                                Return blEnds
+                                Return Me.EndsRW()
                             Case Else
                                 Me.mnCurrentSecIndex += 1
                                 If Me.mnCurrentSecIndex >= Me.mlstSecDatas.Count Then
                                     Me.WriteBufferAndInputRests()
-                                    Dim blEnds As Boolean = Me.EndsRW()
-                                    Return blEnds
+                                    Return Me.EndsRW()
                                 End If
                                 objSecData = Me.mlstSecDatas.Item(Me.mnCurrentSecIndex)
                         End Select
@@ -708,16 +690,16 @@ Class clsIniRW
                         ' This orders the header just read against the target. Two configured
                         ' sections compare by table index, and a configured section comes before
                         ' any other. Two unconfigured sections compare by String.Compare.
-                        Dim nWRIdxS As Integer = Me.GetSecOrder(sSecNameComp)
-                        If nWRIdxS >= 0 Then
+                        Dim nReadSecIndex As Integer = Me.GetSecOrder(sSecNameComp)
+                        If nReadSecIndex >= 0 Then
                             If objSecData.SecIndex >= 0 Then
-                                nComp = nWRIdxS - objSecData.SecIndex
+                                nComp = nReadSecIndex - objSecData.SecIndex
                             Else
                                 nComp = -1
                             End If
                         Else
                             If objSecData.SecIndex < 0 Then
-                                nComp = [String].Compare(sSecNameComp, objSecData.SecNameRaw)
+                                nComp = String.Compare(sSecNameComp, objSecData.SecNameRaw)
                             Else
                                 nComp = 1
                             End If
@@ -733,8 +715,7 @@ Class clsIniRW
                             If Me.mnCurrentSecIndex >= Me.mlstSecDatas.Count Then
                                 ' 指定されたセクションをすべて書いたので、残りの行をそのまま書く
                                 Me.WriteBufferAndInputRests()
-                                Dim blEnds As Boolean = Me.EndsRW()
-                                Return blEnds
+                                Return Me.EndsRW()
                             End If
                             objSecData = Me.mlstSecDatas(Me.mnCurrentSecIndex)
                         Else
@@ -750,8 +731,7 @@ Class clsIniRW
             If Me.msLine Is Nothing Then
                 ' ファイル最後まで読んだので、まだ書いていないセクションを書く
                 Me.WriteRestSections()
-                Dim blEnds As Boolean = Me.EndsRW()
-                Return blEnds
+                Return Me.EndsRW()
             End If
 
             clsPub.ErrMsg(New StackTrace(True), " Program Error! " & Me.ToString & ".clsSaveSection: SaveSection() :  unknown execution path, function last return false . ", "", "", "")
@@ -913,8 +893,8 @@ Class clsIniRW
                         ' SaveSection_UpdateKeys_Compare_ReadKeySmall decides what happens to the
                         ' line.
                         If nComp < 0 Then
-                            Dim retbuferread As RET_SaveSection_UpdateKeys_Compare_ReadKeySmall_WhenLoad = Me.SaveSection_UpdateKeys_Compare_ReadKeySmall_WhenLoad(sKey, sData, IsMultiLineData)
-                            Select Case retbuferread
+                            Dim retWhenLoad As RET_SaveSection_UpdateKeys_Compare_ReadKeySmall_WhenLoad = Me.SaveSection_UpdateKeys_Compare_ReadKeySmall_WhenLoad(sKey, sData, IsMultiLineData)
+                            Select Case retWhenLoad
                                 Case RET_SaveSection_UpdateKeys_Compare_ReadKeySmall_WhenLoad.VALUE_PARSED_AND_READLINE_DONE
                                     Continue While
                                 Case RET_SaveSection_UpdateKeys_Compare_ReadKeySmall_WhenLoad.FINDEOF_DURING_VALUE_MUTILINE_READING
@@ -1087,8 +1067,8 @@ Class clsIniRW
                         If nPosComment >= 1 Then
                             If bWriteComment Then
                                 Dim sSP As String = Me.GetTabSpaceStr(nPosComment)
-                                Dim sQueAfterLastSemicolon As String = sSP & Me.msLine.Substring(nPosComment)
-                                Me.WriteLine(sQueAfterLastSemicolon)
+                                Dim sCommentLine As String = sSP & Me.msLine.Substring(nPosComment)
+                                Me.WriteLine(sCommentLine)
                             End If
                         End If
                         Exit While
@@ -1124,7 +1104,7 @@ Class clsIniRW
                 ByVal bMutiLine As Boolean _
             ) As RET_SaveSection_UpdateKeys_Compare0
 
-            Dim HLenPn2 As Integer
+            Dim nGap As Integer
             Dim objSecData As clsSectionData = Me.mlstSecDatas.Item(Me.mnCurrentSecIndex)
             Dim sKeyComp As String
 
@@ -1133,59 +1113,59 @@ Class clsIniRW
 
             sKeyData = sKeyComp & "=""" & objSecData.Values(Me.mnCurrentKeyNo) & """"
 
-            Dim nPosMLAsk As Integer
+            Dim nPosMLComment As Integer
             If bMutiLine Then
-                Dim retSkpEnd As RET_SaveSection_UpdateKeys_SkipMutiLineEnd = Me.SaveSection_UpdateKeys_SkipMutiLineEnd(False, False, nPosMLAsk)
+                Dim retSkpEnd As RET_SaveSection_UpdateKeys_SkipMutiLineEnd = Me.SaveSection_UpdateKeys_SkipMutiLineEnd(False, False, nPosMLComment)
                 If retSkpEnd = RET_SaveSection_UpdateKeys_SkipMutiLineEnd.FINDEOF_DURING_MUTILINE_READING Then
                     Return RET_SaveSection_UpdateKeys_Compare0.FOUNDEOF_WHILE_READING_MULTI_LINE
                 End If
                 ' 複数行の値の後ろにコメントがある場合、コメントを残す
-                If nPosMLAsk >= 0 Then
+                If nPosMLComment >= 0 Then
                     ' Keeps a comment that followed the closing quote of the old multi-line value.
                     ' Example: the new line ab="x" is 6 long, and the closing line <tab><tab>yz"
-                    ' ;c gives nEqu 0 and comment column 7. That is 7 - 6 + 1 = 2 spaces, giving
-                    ' ab="x"  ;c. When nMalt reaches the column, the gap is
+                    ' ;c gives nPosTopBlank 0 and comment column 7. That is 7 - 6 + 1 = 2 spaces, giving
+                    ' ab="x"  ;c. When nNewLength reaches the column, the gap is
                     ' GetTabSpaceStr(TabStringCount), which is one space with the value 6.
-                    Dim sData_dosTopBlank As String
-                    Dim nEqu As Integer
-                    Dim nMalt As Integer
+                    Dim sMultiLineTopBlank As String
+                    Dim nPosTopBlank As Integer
+                    Dim nNewLength As Integer
                     Dim sTopBlank As String
 
-                    sData_dosTopBlank = Me.GetMultiLinedTopBlank(sKeyComp)
+                    sMultiLineTopBlank = Me.GetMultiLinedTopBlank(sKeyComp)
 
-                    nEqu = Me.msLine.LastIndexOf(sData_dosTopBlank)
+                    nPosTopBlank = Me.msLine.LastIndexOf(sMultiLineTopBlank)
 
-                    If nEqu < 0 Then
-                        nMalt = sKeyData.Length
+                    If nPosTopBlank < 0 Then
+                        nNewLength = sKeyData.Length
                     Else
-                        nMalt = sKeyData.Length - nEqu
+                        nNewLength = sKeyData.Length - nPosTopBlank
                     End If
 
                     Dim iTabAddSpaceCount As Integer
-                    If nMalt >= nPosMLAsk Then
+                    If nNewLength >= nPosMLComment Then
                         iTabAddSpaceCount = clsIniRW.TabStringCount
                     Else
-                        iTabAddSpaceCount = nPosMLAsk - nMalt + 1
+                        iTabAddSpaceCount = nPosMLComment - nNewLength + 1
                     End If
                     sTopBlank = Me.GetTabSpaceStr(iTabAddSpaceCount)
 
-                    sKeyData = sKeyData & sTopBlank & Me.msLine.Substring(nPosMLAsk)
+                    sKeyData = sKeyData & sTopBlank & Me.msLine.Substring(nPosMLComment)
                 End If
             ElseIf nPosComment <> -1 Then
                 ' 読んだ行のコメントを、新しい値の後ろに付ける
-                HLenPn2 = nPosComment - sKeyData.Length
+                nGap = nPosComment - sKeyData.Length
                 ' The gap is the old comment column, just after the old closing quote, minus the
                 ' new line's length. Spaces the old line had before the comment are not counted.
                 ' Example: old ab="xyz"  ;c has column 8 and new ab="x" is 6 long, so 2 spaces
                 ' give ab="x"  ;c. A new line of 8 or more gets no gap.
-                If HLenPn2 < 0 Then
+                If nGap < 0 Then
                     nPosComment = clsIniRW.TabStringCount
                 End If
 
                 Dim sSpace As String
 
-                If HLenPn2 > 0 Then
-                    sSpace = Me.GetTabSpaceStr(HLenPn2)
+                If nGap > 0 Then
+                    sSpace = Me.GetTabSpaceStr(nGap)
                 Else
                     sSpace = ""
                 End If
@@ -1253,21 +1233,21 @@ Class clsIniRW
             ' Example: key k with a 100-character value needs 1 + 4 + 100 = 105, which is not
             ' below 80. The value is cut into pieces of 78 and 22 characters, joined by CRLF and
             ' two tabs.
-            Dim n1Limi As Integer
-            n1Limi = clsIniRW.mn1LineStringCount - sAddSpace.Length
+            Dim n1LineLimit As Integer
+            n1LineLimit = clsIniRW.mn1LineStringCount - sAddSpace.Length
             ' A value shorter than 78 stays on one line even when key and value together reach 80,
             ' e.g. key abc with 76 characters.
-            If sValue.Length < n1Limi Then
+            If sValue.Length < n1LineLimit Then
                 Return sValue.Clone
             End If
-            ToMultiLinedValue = sValue.Substring(0, n1Limi)
-            Dim iByte As Integer = n1Limi
-            While iByte < sValue.Length
-                Dim nSepee As Integer
-                nSepee = sValue.Length - iByte
-                If nSepee > n1Limi Then nSepee = n1Limi
-                ToMultiLinedValue = ToMultiLinedValue & vbCrLf & sAddSpace & sValue.Substring(iByte, nSepee)
-                iByte += nSepee
+            ToMultiLinedValue = sValue.Substring(0, n1LineLimit)
+            Dim nPosPiece As Integer = n1LineLimit
+            While nPosPiece < sValue.Length
+                Dim nPieceLength As Integer
+                nPieceLength = sValue.Length - nPosPiece
+                If nPieceLength > n1LineLimit Then nPieceLength = n1LineLimit
+                ToMultiLinedValue = ToMultiLinedValue & vbCrLf & sAddSpace & sValue.Substring(nPosPiece, nPieceLength)
+                nPosPiece += nPieceLength
             End While
         End Function
 
@@ -1344,8 +1324,8 @@ Class clsIniRW
             Else
                 sSP = ""
             End If
-            Dim sQueAfterLastSemicolon As String = sSP & sChar
-            Me.WriteLine(sQueAfterLastSemicolon)
+            Dim sCommentLine As String = sSP & sChar
+            Me.WriteLine(sCommentLine)
         End Sub
 
         ''' <summary>
@@ -1357,8 +1337,7 @@ Class clsIniRW
         Private Function GetKeyAndData(ByRef sKey As String, ByRef sData As String, ByRef sComment As String, ByRef nPosComment As Integer, ByRef IsMultiLineData As Boolean) As Boolean
             Dim nPosiValueFirstDQ As Integer = Me.msLine.IndexOfAny("=""".ToCharArray)
             If nPosiValueFirstDQ < 0 Then
-                Dim sTrim As String = Me.msLine
-                If sTrim.Trim(" "c).Length <> 0 Then
+                If Me.msLineTrim.Length <> 0 Then
                     sComment = Nothing
                     nPosComment = -1
                 End If
@@ -1711,10 +1690,10 @@ Class clsIniRW
                 Dim i1 As Integer
 
                 For i1 = 1 To Me.mlstKeys.Count - 1
-                    Dim tCompare As Integer = [String].Compare(Me.mlstKeys(i1 - 1), Me.mlstKeys(i1))
-                    If tCompare = 0 Then
+                    Dim nCompare As Integer = String.Compare(Me.mlstKeys(i1 - 1), Me.mlstKeys(i1))
+                    If nCompare = 0 Then
                         Return False
-                    ElseIf tCompare > 0 Then
+                    ElseIf nCompare > 0 Then
                         blSort = True
                         Exit For
                     End If
@@ -1754,7 +1733,7 @@ Class clsIniRW
                         If sec2 >= 0 Then
                             Return 1
                         End If
-                        Return [String].Compare(other1.SecNameRaw, other2.SecNameRaw)
+                        Return String.Compare(other1.SecNameRaw, other2.SecNameRaw)
                     ElseIf sec2 >= 0 Then
                         Return other1.SecIndex - other2.SecIndex
                     End If
@@ -1830,8 +1809,7 @@ Class clsIniRW
             ' AddSectionData may rewrite the caller's value lists in place when values need
             ' wrapping.
             If Not Me.AddSectionData(sSectionName, lstKeys, lstValues, False) Then Return False
-            Dim blRet As Boolean = MyBase.SaveSection()
-            Return blRet
+            Return MyBase.SaveSection()
         End Function
 
         ''' <summary>
@@ -1974,13 +1952,13 @@ Class clsIniRW
                     Else
                         nSpaceEnd = Me.msLine.Length
                     End If
-                    Dim sRepStringSkipped As String
+                    Dim sLineValue As String
                     If Me.msLine.StartsWith(sMultiSpace) Then
-                        sRepStringSkipped = Me.msLine.Substring(sMultiSpace.Length, nSpaceEnd - sMultiSpace.Length)
+                        sLineValue = Me.msLine.Substring(sMultiSpace.Length, nSpaceEnd - sMultiSpace.Length)
                     Else
-                        sRepStringSkipped = Me.msLine.Substring(0, nSpaceEnd)
+                        sLineValue = Me.msLine.Substring(0, nSpaceEnd)
                     End If
-                    sReadValues &= sRepStringSkipped
+                    sReadValues &= sLineValue
 
                     sMultiReadValueRaw &= vbCrLf & Me.msLine.Substring(0, nSpaceEnd)
                     If nPosDQ >= 0 Then
