@@ -489,9 +489,6 @@ Partial Friend Class clsmtCalc
 
 		Dim i1 As System.ConsoleKeyInfo
 
-		Dim obj1 As New clsStringNumber
-		Dim obj2 As New clsStringNumber
-		Dim objAns As New clsStringNumber
 		msResultFormat = ""
 		Dim objResult As New clsStringNumber
 
@@ -1389,7 +1386,6 @@ Partial Friend Class clsmtCalc
 				nBracketEndPos = nPos + 1
 			Loop While True
 
-			Dim sByuBracket As String = sByu2.Substring(nBracket2ndStaPos + 1, nBracketEndPos - nBracket2ndStaPos).Trim(CChar(" "))
 			Dim objSecondBracket As New clsStringNumber
 			n = ParseA_Ope_B(sByu2, objSecondBracket)
 			If n = False Then
@@ -1508,7 +1504,7 @@ Partial Friend Class clsmtCalc
 
 				Dim rngSkipSta2 As New stRange(nState, rngSkipSta.nEnd, msLine)
 				Dim rngSkipEnd2 As New stRange
-				nOperatorPos = CInt(SkipSpace2(rngSkipSta2, rngSkipEnd2))
+				n = SkipSpace2(rngSkipSta2, rngSkipEnd2)
 				If n = False Then
 					nPosNextParse_Out = rngParse.nEnd + 1
 					objRet = objNum1st
@@ -1617,9 +1613,9 @@ Partial Friend Class clsmtCalc
 		Dim sOld As String = Me.msLine
 		Me.msLine = strParseData.Replace("" & vbCrLf, Nothing)
 
-		Dim sRet As String = CStr(ParseMultiTerms(currentFunc, 0, Me.msLine.Length - 1, objRet, nReadPosNext))
+		Dim bRet As Boolean = ParseMultiTerms(currentFunc, 0, Me.msLine.Length - 1, objRet, nReadPosNext)
 		Me.msLine = sOld
-		Return CBool(sRet)
+		Return bRet
 
 	End Function
 	''' <summary>
@@ -2043,10 +2039,9 @@ Partial Friend Class clsmtCalc
 			icntdim += 1
 			istapos += 1
 		Loop While True
-		Dim sckinputfield As String = rngSkipArgs.ToString
 
-		objFuncDef.msArgs = CType(System.Array.CreateInstance(GetType(String), icntdim), String())
-		objFuncDef.mobjArgValues = CType(System.Array.CreateInstance(GetType(clsStringNumber), icntdim), clsStringNumber())
+		objFuncDef.msArgs = New String(icntdim - 1) {}
+		objFuncDef.mobjArgValues = New clsStringNumber(icntdim - 1) {}
 		istapos = rngSkipArgs.nSta
 		icntdim = 0
 		Do
@@ -2103,8 +2098,8 @@ Partial Friend Class clsmtCalc
 				' Call by [1,234,567]. Treated as 1 arg if a 1-arg function is registered.
 				Dim fdefwork As New clsFunctionDef
 				fdefwork.msName = objFuncDef.msName
-				fdefwork.msArgs = CType(System.Array.CreateInstance(GetType(String), 1), String())
-				fdefwork.mobjArgValues = CType(System.Array.CreateInstance(GetType(clsStringNumber), 1), clsStringNumber())
+				fdefwork.msArgs = New String(0) {}
+				fdefwork.mobjArgValues = New clsStringNumber(0) {}
 				fdefwork.msArgs(0) = ""
 				fdefwork.mobjArgValues(0) = New clsStringNumber
 
@@ -2118,9 +2113,9 @@ Partial Friend Class clsmtCalc
 				End If
 			Else
 				' Call by [123456]. No comma at all, treated as 1 arg.
-				objFuncDef.msArgs = CType(System.Array.CreateInstance(GetType(String), 1), String())
+				objFuncDef.msArgs = New String(0) {}
 				objFuncDef.msArgs(0) = rngArgs.ToString.Trim(CChar(" "))
-				objFuncDef.mobjArgValues = CType(System.Array.CreateInstance(GetType(clsStringNumber), 1), clsStringNumber())
+				objFuncDef.mobjArgValues = New clsStringNumber(0) {}
 				objFuncDef.mobjArgValues(0) = New clsStringNumber
 				Return True
 			End If
@@ -2145,7 +2140,7 @@ Partial Friend Class clsmtCalc
 			objFuncDef.msArgs = rngArgs.ToString.Split(comma, System.StringSplitOptions.RemoveEmptyEntries)
 			isubdim = objFuncDef.msArgs.Length
 
-			objFuncDef.mobjArgValues = CType(System.Array.CreateInstance(GetType(clsStringNumber), isubdim), clsStringNumber())
+			objFuncDef.mobjArgValues = New clsStringNumber(isubdim - 1) {}
 			For i1 As Integer = 0 To objFuncDef.mobjArgValues.Length - 1
 				objFuncDef.mobjArgValues(i1) = New clsStringNumber
 			Next
@@ -2153,8 +2148,8 @@ Partial Friend Class clsmtCalc
 
 		End If
 
-		objFuncDef.msArgs = CType(System.Array.CreateInstance(GetType(String), isubdim), String())
-		objFuncDef.mobjArgValues = CType(System.Array.CreateInstance(GetType(clsStringNumber), isubdim), clsStringNumber())
+		objFuncDef.msArgs = New String(isubdim - 1) {}
+		objFuncDef.mobjArgValues = New clsStringNumber(isubdim - 1) {}
 		istapos = rngArgs.nSta
 		isubdim = 0
 		Do
@@ -2329,7 +2324,6 @@ Partial Friend Class clsmtCalc
 		Dim rngNum1 As stRange
 		Dim rngfirstckech As stRange
 
-		Dim objvarname As Object = Nothing
 		rngNumTmp2 = New stRange(0, nPosEqual - 1, msLine)
 		rngSkipStaNum1 = Nothing
 		n = SkipSpace2(rngNumTmp2, rngSkipStaNum1)
@@ -2351,7 +2345,6 @@ Partial Friend Class clsmtCalc
 			Return True
 		End If
 
-		objvarname = Nothing
 		rngfirstckech = New stRange(0, Me.msLine.Length - 1, msLine)
 		Dim rngSkipStaEnd2 As New stRange
 		n = SkipSpace2(rngfirstckech, rngSkipStaEnd2)
@@ -2599,7 +2592,6 @@ Partial Friend Class clsmtCalc
 		' is still tried as a number below.
 		If clsFunctionDef.IsFuncNameLetter(cOpe, 0) Then
 			sNamecheck = msLine.Substring(rngSkipStaNum.nSta, rngSkipStaNum.Length)
-			objFuncRes = Nothing
 			' Parameters are checked before globals, so a parameter hides a global with the same
 			' name and no warning is given.
 			If currentFunc Is Nothing = False Then
@@ -2612,7 +2604,6 @@ Partial Friend Class clsmtCalc
 					Return True
 				End If
 			End If
-			objVarRes = Nothing
 			objVarRes = Me.mobjConstVarList(sNamecheck)
 			If objVarRes Is Nothing = False Then
 				objResult = objVarRes.SNum.Clone
@@ -3168,7 +3159,8 @@ Partial Friend Class clsmtCalc
 
 		Dim n, nValue As Integer
 		Dim b As Boolean
-		Dim sVarsd, sFuncs, sTmp As String
+		Dim bVars, bFuncs As Boolean
+		Dim sTmp As String
 		' Splits into at most three words. One word shows the switch, two words change a switch or
 		' save, and three words set a number. The input is lowercased, so the keywords are
 		' case-insensitive.
@@ -3268,27 +3260,27 @@ Partial Friend Class clsmtCalc
 			Return False
 		End If
 
-		sVarsd = CStr(False)
-		sFuncs = CStr(False)
+		bVars = False
+		bFuncs = False
 		If a1(1) = "a" Or a1(1) = "all" _
 							Or a1(1) = "v" Or a1(1) = "variable" Or a1(1) = "variables" Then
 
-			sVarsd = CStr(True)
+			bVars = True
 		End If
 
 		' INI_SEC_FUNCTION reads "functions", so this test accepts "save functions".
 		If a1(1) = "a" Or a1(1) = "all" _
 							Or a1(1) = "f" Or a1(1) = "function" Or a1(1) = INI_SEC_FUNCTION Then
-			sFuncs = CStr(True)
+			bFuncs = True
 		End If
 
-		If CBool(sVarsd) = False And CBool(sFuncs) = False Then
+		If bVars = False And bFuncs = False Then
 			System.Console.WriteLine("unknown args on save command.")
 			Return False
 
 		End If
 
-		b = ParseSaveCommand_SaveVarsAndFuncs(CBool(sVarsd), CBool(sFuncs))
+		b = ParseSaveCommand_SaveVarsAndFuncs(bVars, bFuncs)
 
 		Return True
 	End Function
@@ -3396,7 +3388,7 @@ Partial Friend Class clsmtCalc
 	Private Function ParseLoadCommand() As Boolean
 		Dim sLine As String = msLine.ToLower()
 		Dim n As Boolean
-		Dim sVarsd, sFuncs As String
+		Dim bVars, bFuncs As Boolean
 		Dim a1() As String = sLine.Trim(CChar(" ")).Split(New Char() {" "c, ControlChars.Tab}, 2, System.StringSplitOptions.RemoveEmptyEntries)
 		If a1.Length <> 2 Then
 			System.Console.WriteLine("unknown args .")
@@ -3407,24 +3399,24 @@ Partial Friend Class clsmtCalc
 			Return True
 		End If
 
-		sVarsd = CStr(False)
-		sFuncs = CStr(False)
+		bVars = False
+		bFuncs = False
 		If a1(1) = "a" Or a1(1) = "all" _
 							Or a1(1) = "v" Or a1(1) = "variable" Or a1(1) = "variables" Then
-			sVarsd = CStr(True)
+			bVars = True
 		End If
 
 		If a1(1) = "a" Or a1(1) = "all" _
 							Or a1(1) = "f" Or a1(1) = "function" Or a1(1) = INI_SEC_FUNCTION Then
-			sFuncs = CStr(True)
+			bFuncs = True
 		End If
-		If CBool(sVarsd) = False And CBool(sFuncs) = False Then
+		If bVars = False And bFuncs = False Then
 			System.Console.WriteLine("unknown args on save command.")
 			Return False
 
 		End If
 
-		n = ParseLoadCommand_LoadVarsAndFuncs(CBool(sVarsd), CBool(sFuncs))
+		n = ParseLoadCommand_LoadVarsAndFuncs(bVars, bFuncs)
 		Return True
 
 	End Function
