@@ -196,7 +196,7 @@ Partial Friend Class clsmtCalc
 		''' Full ordering of names within one group. String.CompareTo uses the current culture's
 		''' rules.
 		''' </summary>
-		Friend Class clsListWithHullKeyComparer
+		Friend Class clsListWithFullKeyComparer
 			Implements IComparer(Of String)
 			''' <summary>
 			''' Comapres full key, called between same Dic key. 
@@ -439,7 +439,7 @@ Partial Friend Class clsmtCalc
 		''' &lt; "f(a)" &lt; "f(a, b)". While ArgMatchOff is set, equal names compare equal whatever
 		''' the count.
 		''' </summary>
-		Friend Class clsListWithHullKeyComparer
+		Friend Class clsListWithFullKeyComparer
 			Implements IComparer(Of clsFunctionDef)
 			''' <summary>
 			''' Comapres full key, called between same Dic key. 
@@ -1003,16 +1003,16 @@ Partial Friend Class clsmtCalc
 		' as an exception.
 		clsStringNumber.DivideErrorException = True
 
-		Dim objDicComparer1 As New clsConstVarDef.clsListWithHullKeyComparer
-		Dim objDicComparer2 As New clsConstVarDef.clsDicKeyComparer
-		mobjConstVarList = New clsArrayHash(Of String, clsConstVarDef.clsSNumWithSavedValue)(256, objDicComparer2, objDicComparer1)
-		mobjConstVarList.SetListFullKeyComparer(objDicComparer1)
+		Dim objVarListComparer As New clsConstVarDef.clsListWithFullKeyComparer
+		Dim objVarDicComparer As New clsConstVarDef.clsDicKeyComparer
+		mobjConstVarList = New clsArrayHash(Of String, clsConstVarDef.clsSNumWithSavedValue)(256, objVarDicComparer, objVarListComparer)
+		mobjConstVarList.SetListFullKeyComparer(objVarListComparer)
 
-		Dim objDicListComparer1 As New clsFunctionDef.clsListWithHullKeyComparer
-		Dim objDicComparer As New clsFunctionDef.clsDicKeyComparer
+		Dim objFuncListComparer As New clsFunctionDef.clsListWithFullKeyComparer
+		Dim objFuncDicComparer As New clsFunctionDef.clsDicKeyComparer
 
-		mobjFuncList = New clsArrayHash(Of clsFunctionDef, clsFunctionDef.clsContentWithSavedValue)(256, objDicComparer, objDicListComparer1)
-		mobjFuncList.SetListFullKeyComparer(objDicListComparer1)
+		mobjFuncList = New clsArrayHash(Of clsFunctionDef, clsFunctionDef.clsContentWithSavedValue)(256, objFuncDicComparer, objFuncListComparer)
+		mobjFuncList.SetListFullKeyComparer(objFuncListComparer)
 
 		' Lookups must distinguish argument counts by default. Only GetEndBracketPosWithNum
 		' switches this off, and only briefly.
@@ -1272,38 +1272,38 @@ Partial Friend Class clsmtCalc
 		End If
 
 		'	'--------------------------------------- tryed bracket
-		Dim sByu2 As String
-		sByu2 = strParseData.Substring(nNext2ndNumPos).Trim(CChar(" "))
+		Dim sRight As String
+		sRight = strParseData.Substring(nNext2ndNumPos).Trim(CChar(" "))
 
 		'	'----------------------------------  2nd num is first char is bracket
-		Dim nBracket2ndStaPos As Integer = sByu2.IndexOfAny("(){}[]")
+		Dim nBracket2ndStaPos As Integer = sRight.IndexOfAny("(){}[]")
 		Dim nNext1stOpePos As Integer
 		Dim nNextOpePos As Integer
 
 		If nBracket2ndStaPos < 0 Then
 			'	'---------------------------------- 2nd num and brackets do not mix.
 			nNext1stOpePos = -1
-			nNextOpePos = sByu2.IndexOfAny("-+*/m")
+			nNextOpePos = sRight.IndexOfAny("-+*/m")
 			If nNextOpePos >= 0 Then
 				nNext1stOpePos = nNextOpePos + 1
 			End If
-			If nNextOpePos >= 0 AndAlso sByu2(nNextOpePos) = "m"c Then
+			If nNextOpePos >= 0 AndAlso sRight(nNextOpePos) = "m"c Then
 				'		'	'---------------------------------------------  2nd num is MOD.
-				If nNextOpePos <= sByu2.Length - 1 - 2 Then
-					If sByu2.Substring(nNextOpePos, 3) = "mod" Then
+				If nNextOpePos <= sRight.Length - 1 - 2 Then
+					If sRight.Substring(nNextOpePos, 3) = "mod" Then
 						nNext1stOpePos = nNext1stOpePos + 3
 					End If
 				Else
-					System.Console.WriteLine("un-recognized operator. mod?. > {0}", sByu2.Substring(nNextOpePos))
+					System.Console.WriteLine("un-recognized operator. mod?. > {0}", sRight.Substring(nNextOpePos))
 					Return False
 				End If
 			End If
 
 			If nNextOpePos < 0 Then
 				'//-------------------------------------------- 2nd number is last
-				n = objSecond.SetStringNum2(sByu2)
+				n = objSecond.SetStringNum2(sRight)
 				If n = False Then
-					System.Console.WriteLine("Unrecognized number. > {0}", sByu2)
+					System.Console.WriteLine("Unrecognized number. > {0}", sRight)
 					Return False
 				End If
 
@@ -1313,16 +1313,16 @@ Partial Friend Class clsmtCalc
 				If strParseData(ope1) = "-" Or strParseData(ope1) = "+" Then
 					' The "-" is moved onto the remaining text so it applies only to its first
 					' term. "10-2+3" becomes 10 + ("-2+3") = 10 + 1 = 11.
-					Dim sByuSigned As String
+					Dim sRightSigned As String
 					If strParseData(ope1) = "-" Then
-						sByuSigned = ("-" & sByu2)
+						sRightSigned = ("-" & sRight)
 					Else
-						sByuSigned = sByu2
+						sRightSigned = sRight
 					End If
 
-					n = ParseA_Ope_B(sByuSigned, objSecond)
+					n = ParseA_Ope_B(sRightSigned, objSecond)
 					If n = False Then
-						System.Console.WriteLine("Unrecognized number. > {0}", sByu2)
+						System.Console.WriteLine("Unrecognized number. > {0}", sRight)
 						Return False
 					End If
 					objRet = objFirst + objSecond
@@ -1330,14 +1330,14 @@ Partial Friend Class clsmtCalc
 
 				End If
 
-				Dim sByu3 As String
-				sByu3 = strParseData.Substring(0, nNext2ndNumPos + nNextOpePos).Trim(CChar(" "))
-				n = ParseA_Ope_B(sByu3, objFirst)
+				Dim sPart As String
+				sPart = strParseData.Substring(0, nNext2ndNumPos + nNextOpePos).Trim(CChar(" "))
+				n = ParseA_Ope_B(sPart, objFirst)
 				If n = False Then
 					Return False
 				End If
-				sByu3 = sByu2.Substring(nNext1stOpePos).Trim(CChar(" "))
-				n = ParseA_Ope_B(sByu3, objSecond)
+				sPart = sRight.Substring(nNext1stOpePos).Trim(CChar(" "))
+				n = ParseA_Ope_B(sPart, objSecond)
 				If n = False Then
 					Return False
 				End If
@@ -1353,7 +1353,7 @@ Partial Friend Class clsmtCalc
 		ElseIf nBracket2ndStaPos >= 0 Then
 			'	'-----------------------------------------------------------------------------------------------
 
-			Select Case sByu2(nBracket2ndStaPos)
+			Select Case sRight(nBracket2ndStaPos)
 				Case "("c
 					sNum1st = "()"
 				Case "{"c
@@ -1361,7 +1361,7 @@ Partial Friend Class clsmtCalc
 				Case "["c
 					sNum1st = "[]"
 				Case Else
-					System.Console.WriteLine("un-paired bracket : {0}.", sByu2.Substring(nBracket2ndStaPos))
+					System.Console.WriteLine("un-paired bracket : {0}.", sRight.Substring(nBracket2ndStaPos))
 					Return False
 			End Select
 			Dim nBracketEndPos As Integer = nBracket2ndStaPos + 1
@@ -1369,12 +1369,12 @@ Partial Friend Class clsmtCalc
 
 			Dim nPos As Integer
 			Do
-				nPos = sByu2.IndexOfAny(sNum1st, nBracketEndPos)
+				nPos = sRight.IndexOfAny(sNum1st, nBracketEndPos)
 				If nPos < 0 Then
-					System.Console.WriteLine("not found bracket ""{0}"": > {1}. ", sNum1st.Chars(1), sByu2.Substring(nBracket2ndStaPos))
+					System.Console.WriteLine("not found bracket ""{0}"": > {1}. ", sNum1st.Chars(1), sRight.Substring(nBracket2ndStaPos))
 					Return False
 				End If
-				If sByu2.Chars(nPos) = sNum1st.Chars(0) Then
+				If sRight.Chars(nPos) = sNum1st.Chars(0) Then
 					nNestCount += 1
 				Else
 					nNestCount -= 1
@@ -1387,7 +1387,7 @@ Partial Friend Class clsmtCalc
 			Loop While True
 
 			Dim objSecondBracket As New clsStringNumber
-			n = ParseA_Ope_B(sByu2, objSecondBracket)
+			n = ParseA_Ope_B(sRight, objSecondBracket)
 			If n = False Then
 				Return False
 			End If
@@ -1412,11 +1412,11 @@ Partial Friend Class clsmtCalc
 		msLine = sInput.Replace("" & vbCrLf, Nothing)
 
 		Dim nPosNextParse_Out As Integer
-		Dim nRet As Boolean
+		Dim bRet As Boolean
 
-		nRet = ParseMultiTerms(Nothing, 0, msLine.Length - 1, objRet, nPosNextParse_Out)
+		bRet = ParseMultiTerms(Nothing, 0, msLine.Length - 1, objRet, nPosNextParse_Out)
 
-		If nRet = True Then
+		If bRet = True Then
 			Dim objConstVarDef As clsConstVarDef.clsSNumWithSavedValue
 			' Each successful result is stored in the variable "__result". Names may start with
 			' "_", so later input can refer to it.
@@ -1434,7 +1434,7 @@ Partial Friend Class clsmtCalc
 			End If
 
 		End If
-		Return nRet
+		Return bRet
 
 	End Function
 
@@ -1982,16 +1982,16 @@ Partial Friend Class clsmtCalc
 			If Not (nPosFactorialStart = -1) AndAlso nPosFactorialStart <= nPosParseEnd Then
 				If msLine.Chars(nPosFactorialStart) = "!"c Then
 					Dim nBangPos As Integer = nPosFactorialStart
-					Dim nNumCation As Integer = 1
+					Dim nBangCount As Integer = 1
 
 					' Counts consecutive "!" characters. For "(5)!!" the count is 2, and
-					' Getfactorial returns 5*3*1 = 15.
+					' GetFactorial returns 5*3*1 = 15.
 					Do While True
 						If nBangPos + 1 <= nPosParseEnd Then
 							If nBangPos + 1 < msLine.Length Then
 								If msLine.Chars(nBangPos + 1) = "!"c Then
 									nBangPos += 1
-									nNumCation += 1
+									nBangCount += 1
 									Continue Do
 
 								End If
@@ -2002,7 +2002,7 @@ Partial Friend Class clsmtCalc
 
 					Loop
 
-					objRet = Getfactorial(objRet, nNumCation)
+					objRet = GetFactorial(objRet, nBangCount)
 					stBracketInfo.nPosNextParse = nBangPos + 1
 				End If
 			End If
@@ -2029,38 +2029,38 @@ Partial Friend Class clsmtCalc
 
 		' The argument count is the number of commas plus one. It is counted first so the arrays
 		' can be sized before filling.
-		Dim icntdim As Integer = 1
-		Dim istapos As Integer = rngSkipArgs.nSta
+		Dim nArgCount As Integer = 1
+		Dim nPosSta As Integer = rngSkipArgs.nSta
 		Do
-			istapos = msLine.IndexOf(",", istapos, rngSkipArgs.nEnd - istapos + 1)
-			If istapos < rngSkipArgs.nSta Then
+			nPosSta = msLine.IndexOf(",", nPosSta, rngSkipArgs.nEnd - nPosSta + 1)
+			If nPosSta < rngSkipArgs.nSta Then
 				Exit Do
 			End If
-			icntdim += 1
-			istapos += 1
+			nArgCount += 1
+			nPosSta += 1
 		Loop While True
 
-		objFuncDef.msArgs = New String(icntdim - 1) {}
-		objFuncDef.mobjArgValues = New clsStringNumber(icntdim - 1) {}
-		istapos = rngSkipArgs.nSta
-		icntdim = 0
+		objFuncDef.msArgs = New String(nArgCount - 1) {}
+		objFuncDef.mobjArgValues = New clsStringNumber(nArgCount - 1) {}
+		nPosSta = rngSkipArgs.nSta
+		nArgCount = 0
 		Do
-			Dim iendpos As Integer = msLine.IndexOf(",", istapos, rngSkipArgs.nEnd - istapos + 1)
-			Dim sckwork As String
-			If iendpos < 0 Then
-				sckwork = msLine.Substring(istapos, rngSkipArgs.nEnd - istapos + 1)
+			Dim nPosComma As Integer = msLine.IndexOf(",", nPosSta, rngSkipArgs.nEnd - nPosSta + 1)
+			Dim sArg As String
+			If nPosComma < 0 Then
+				sArg = msLine.Substring(nPosSta, rngSkipArgs.nEnd - nPosSta + 1)
 			Else
-				sckwork = msLine.Substring(istapos, iendpos - istapos)
+				sArg = msLine.Substring(nPosSta, nPosComma - nPosSta)
 			End If
 
-			objFuncDef.msArgs(icntdim) = sckwork.Trim(CChar(" "))
-			objFuncDef.mobjArgValues(icntdim) = New clsStringNumber
+			objFuncDef.msArgs(nArgCount) = sArg.Trim(CChar(" "))
+			objFuncDef.mobjArgValues(nArgCount) = New clsStringNumber
 
-			If iendpos < 0 Then
+			If nPosComma < 0 Then
 				Exit Do
 			End If
-			icntdim += 1
-			istapos = iendpos + 1
+			nArgCount += 1
+			nPosSta = nPosComma + 1
 		Loop While True
 
 		Return True
@@ -2073,8 +2073,8 @@ Partial Friend Class clsmtCalc
 	''' </summary>
 	Private Function GetArgsWhenReffer(currentFunc As clsFunctionDef, rngArgs As stRange, ByRef objFuncDef As clsFunctionDef) As Boolean
 
-		Dim isubdim As Integer
-		Dim istapos As Integer
+		Dim nArgCount As Integer
+		Dim nPosSta As Integer
 		Dim n As Boolean
 
 		Dim rngSkipArgs As New stRange
@@ -2096,19 +2096,19 @@ Partial Friend Class clsmtCalc
 			' the text falls through and is split at every comma.
 			If nCommaSpace >= 0 Then
 				' Call by [1,234,567]. Treated as 1 arg if a 1-arg function is registered.
-				Dim fdefwork As New clsFunctionDef
-				fdefwork.msName = objFuncDef.msName
-				fdefwork.msArgs = New String(0) {}
-				fdefwork.mobjArgValues = New clsStringNumber(0) {}
-				fdefwork.msArgs(0) = ""
-				fdefwork.mobjArgValues(0) = New clsStringNumber
+				Dim objOneArgFuncDef As New clsFunctionDef
+				objOneArgFuncDef.msName = objFuncDef.msName
+				objOneArgFuncDef.msArgs = New String(0) {}
+				objOneArgFuncDef.mobjArgValues = New clsStringNumber(0) {}
+				objOneArgFuncDef.msArgs(0) = ""
+				objOneArgFuncDef.mobjArgValues(0) = New clsStringNumber
 
 				' The probe key has exactly one argument, so ContainsKey tests the name plus an
 				' argument count of 1.
-				If Me.mobjFuncList.ContainsKey(fdefwork) = True Then
-					objFuncDef.msArgs = fdefwork.msArgs
+				If Me.mobjFuncList.ContainsKey(objOneArgFuncDef) = True Then
+					objFuncDef.msArgs = objOneArgFuncDef.msArgs
 					objFuncDef.msArgs(0) = rngArgs.ToString.Trim(CChar(" "))
-					objFuncDef.mobjArgValues = fdefwork.mobjArgValues
+					objFuncDef.mobjArgValues = objOneArgFuncDef.mobjArgValues
 					Return True
 				End If
 			Else
@@ -2121,26 +2121,26 @@ Partial Friend Class clsmtCalc
 			End If
 		End If
 
-		isubdim = 1
-		istapos = rngArgs.nSta
+		nArgCount = 1
+		nPosSta = rngArgs.nSta
 		Do
-			Dim iendpos As Integer = msLine.IndexOf(", ", istapos, rngArgs.nEnd - istapos + 1)
-			If iendpos < 1 Then
+			Dim nPosComma As Integer = msLine.IndexOf(", ", nPosSta, rngArgs.nEnd - nPosSta + 1)
+			If nPosComma < 1 Then
 				Exit Do
 			End If
-			isubdim += 1
-			istapos = iendpos + 2
+			nArgCount += 1
+			nPosSta = nPosComma + 2
 		Loop While True
 
 		Dim comma() As Char
-		If isubdim = 1 Then
+		If nArgCount = 1 Then
 			' No ", " was found, so the split is at single commas. Empty pieces are dropped
 			' ("1,,2" gives two arguments), and pieces are not trimmed here.
 			comma = {","c}
 			objFuncDef.msArgs = rngArgs.ToString.Split(comma, System.StringSplitOptions.RemoveEmptyEntries)
-			isubdim = objFuncDef.msArgs.Length
+			nArgCount = objFuncDef.msArgs.Length
 
-			objFuncDef.mobjArgValues = New clsStringNumber(isubdim - 1) {}
+			objFuncDef.mobjArgValues = New clsStringNumber(nArgCount - 1) {}
 			For i1 As Integer = 0 To objFuncDef.mobjArgValues.Length - 1
 				objFuncDef.mobjArgValues(i1) = New clsStringNumber
 			Next
@@ -2148,27 +2148,27 @@ Partial Friend Class clsmtCalc
 
 		End If
 
-		objFuncDef.msArgs = New String(isubdim - 1) {}
-		objFuncDef.mobjArgValues = New clsStringNumber(isubdim - 1) {}
-		istapos = rngArgs.nSta
-		isubdim = 0
+		objFuncDef.msArgs = New String(nArgCount - 1) {}
+		objFuncDef.mobjArgValues = New clsStringNumber(nArgCount - 1) {}
+		nPosSta = rngArgs.nSta
+		nArgCount = 0
 		Do
-			Dim iendpos As Integer = msLine.IndexOf(", ", istapos, rngArgs.nEnd - istapos)
-			Dim sckwork As String
-			If iendpos < 0 Then
-				sckwork = msLine.Substring(istapos, rngArgs.nEnd - istapos + 1)
+			Dim nPosComma As Integer = msLine.IndexOf(", ", nPosSta, rngArgs.nEnd - nPosSta)
+			Dim sArg As String
+			If nPosComma < 0 Then
+				sArg = msLine.Substring(nPosSta, rngArgs.nEnd - nPosSta + 1)
 			Else
-				sckwork = msLine.Substring(istapos, iendpos - istapos)
+				sArg = msLine.Substring(nPosSta, nPosComma - nPosSta)
 			End If
 
-			objFuncDef.msArgs(isubdim) = sckwork.Trim(CChar(" "))
-			objFuncDef.mobjArgValues(isubdim) = New clsStringNumber
+			objFuncDef.msArgs(nArgCount) = sArg.Trim(CChar(" "))
+			objFuncDef.mobjArgValues(nArgCount) = New clsStringNumber
 
-			If iendpos < 1 Then
+			If nPosComma < 1 Then
 				Exit Do
 			End If
-			isubdim += 1
-			istapos = iendpos + 2
+			nArgCount += 1
+			nPosSta = nPosComma + 2
 		Loop While True
 
 		Return True
@@ -2233,13 +2233,13 @@ Partial Friend Class clsmtCalc
 		Dim sLineLo As String = msLine.ToLower()
 
 		Dim n As Boolean
-		Dim a1() As String = sLineLo.Trim(CChar(" ")).Split(New Char() {" "c, ControlChars.Tab}, 2, System.StringSplitOptions.RemoveEmptyEntries)
-		If a1.Length <> 2 Then
+		Dim sWords() As String = sLineLo.Trim(CChar(" ")).Split(New Char() {" "c, ControlChars.Tab}, 2, System.StringSplitOptions.RemoveEmptyEntries)
+		If sWords.Length <> 2 Then
 			Return
 		End If
 
 		' Values are shown in the current display format.
-		If a1(1).StartsWith("a") Or a1(1).StartsWith("v") Then
+		If sWords(1).StartsWith("a") Or sWords(1).StartsWith("v") Then
 			System.Console.WriteLine("constant variable list:")
 			Dim lstSKey As List(Of String) = Nothing
 			Dim lstValues As List(Of clsConstVarDef.clsSNumWithSavedValue) = Nothing
@@ -2261,7 +2261,7 @@ Partial Friend Class clsmtCalc
 			End If
 		End If
 
-		If a1(1).StartsWith("a") Or a1(1).StartsWith("f") Then
+		If sWords(1).StartsWith("a") Or sWords(1).StartsWith("f") Then
 			System.Console.WriteLine("function definition list:")
 			Dim lstkeySource As List(Of clsFunctionDef) = Nothing
 			Dim lstValues As List(Of clsFunctionDef.clsContentWithSavedValue) = Nothing
@@ -2310,113 +2310,113 @@ Partial Friend Class clsmtCalc
 			Return True
 		End If
 
-		Dim objdefNum1 As clsConstVarDef.clsSNumWithSavedValue
-		Dim rngNumTmp2 As stRange
-		Dim rngSkipStaNum1 As stRange
+		Dim objConstVar As clsConstVarDef.clsSNumWithSavedValue
+		Dim rngName As stRange
+		Dim rngNameTrim As stRange
 
 		Dim sTmp As String
 		Dim sConstVarName As String
-		Dim sConstVarName2 As String
-		Dim sConstVarNum As String
+		Dim sOldValue As String
+		Dim sNewValue As String
 
-		Dim nBracketEnd As Integer
-		Dim objresultnum1 As clsConstVarDef.clsSNumWithSavedValue
-		Dim rngNum1 As stRange
-		Dim rngfirstckech As stRange
+		Dim nPosNextParse As Integer
+		Dim objOldConstVar As clsConstVarDef.clsSNumWithSavedValue
+		Dim rngValue As stRange
+		Dim rngLine As stRange
 
-		rngNumTmp2 = New stRange(0, nPosEqual - 1, msLine)
-		rngSkipStaNum1 = Nothing
-		n = SkipSpace2(rngNumTmp2, rngSkipStaNum1)
+		rngName = New stRange(0, nPosEqual - 1, msLine)
+		rngNameTrim = Nothing
+		n = SkipSpace2(rngName, rngNameTrim)
 		If n = False Then
 			System.Console.WriteLine("Cant use 0-size variable name. ", msLine.Substring(nPosEqual))
 			Return True
 		End If
-		sConstVarName = rngSkipStaNum1.ToString
+		sConstVarName = rngNameTrim.ToString
 		' A bracket in the name part makes this a function definition. Any other character from
 		' the set is refused. "m" is in the set, so a variable name containing "m" is refused too.
-		nPosOpeEqual = msLine.IndexOfAny("(){}[]-+*/m^!", rngSkipStaNum1.nSta, rngSkipStaNum1.Length)
+		nPosOpeEqual = msLine.IndexOfAny("(){}[]-+*/m^!", rngNameTrim.nSta, rngNameTrim.Length)
 		If nPosOpeEqual >= 0 Then
 			If msLine.Chars(nPosOpeEqual) <> "("c AndAlso msLine.Chars(nPosOpeEqual) <> "{"c AndAlso msLine.Chars(nPosOpeEqual) <> "["c Then
 				System.Console.WriteLine("Cant use operator ""-+*/m^!"" Or bracket ""{}[]"" In func/varriable name. > {0} ", msLine.Substring(nPosOpeEqual))
 				Return True
 			End If
 
-			n = ParseFunctionCommand(rngSkipStaNum1, nPosEqual, nPosOpeEqual)
+			n = ParseFunctionCommand(rngNameTrim, nPosEqual, nPosOpeEqual)
 			Return True
 		End If
 
-		rngfirstckech = New stRange(0, Me.msLine.Length - 1, msLine)
-		Dim rngSkipStaEnd2 As New stRange
-		n = SkipSpace2(rngfirstckech, rngSkipStaEnd2)
+		rngLine = New stRange(0, Me.msLine.Length - 1, msLine)
+		Dim rngLineTrim As New stRange
+		n = SkipSpace2(rngLine, rngLineTrim)
 
-		Dim bRegName As Boolean = False
+		Dim bUnregister As Boolean = False
 		' Nothing but blanks after "=" means remove the variable.
-		If nPosEqual >= rngSkipStaEnd2.nEnd Then
-			bRegName = True
+		If nPosEqual >= rngLineTrim.nEnd Then
+			bUnregister = True
 		Else
-			rngNum1 = New stRange(nPosEqual + 1, Me.msLine.Length - 1, msLine)
+			rngValue = New stRange(nPosEqual + 1, Me.msLine.Length - 1, msLine)
 			Dim rngSkipTmp As New stRange
-			n = SkipSpace2(rngNum1, rngSkipTmp)
+			n = SkipSpace2(rngValue, rngSkipTmp)
 			If n = False Then
-				bRegName = True
+				bUnregister = True
 			End If
 		End If
 
-		If bRegName Then
-			objdefNum1 = mobjConstVarList.Item(sConstVarName)
-			If objdefNum1 Is Nothing Then
+		If bUnregister Then
+			objConstVar = mobjConstVarList.Item(sConstVarName)
+			If objConstVar Is Nothing Then
 				System.Console.WriteLine("Constant variable ""{0}"" is Not resigered. ", sConstVarName)
 				Return True
 			End If
 			If msResultFormat = "" Then
-				sTmp = objdefNum1.SNum.ToString
+				sTmp = objConstVar.SNum.ToString
 			Else
-				sTmp = objdefNum1.SNum.ToString(msResultFormat)
+				sTmp = objConstVar.SNum.ToString(msResultFormat)
 			End If
 			mobjConstVarList.Remove(sConstVarName)
 			System.Console.WriteLine("Constant variable ""{0}"" Is UN-resigered. value was {1}. ", sConstVarName, sTmp)
 			Return True
 
 		Else
-			objdefNum1 = New clsConstVarDef.clsSNumWithSavedValue
+			objConstVar = New clsConstVarDef.clsSNumWithSavedValue
 
-			objdefNum1.SNum = New clsStringNumber
+			objConstVar.SNum = New clsStringNumber
 
 			' Unlike a function body, the right side is evaluated now, and only the number is
 			' kept.
-			n = Me.ParseMultiTerms(Nothing, rngNum1.nSta, rngNum1.nEnd, objdefNum1.SNum, nBracketEnd)
+			n = Me.ParseMultiTerms(Nothing, rngValue.nSta, rngValue.nEnd, objConstVar.SNum, nPosNextParse)
 			If n = False Then
 				System.Console.WriteLine("""{0}"" is not registered.", sConstVarName)
 				Return True
 			End If
 
 			If msResultFormat = "" Then
-				sConstVarNum = objdefNum1.SNum.ToString
+				sNewValue = objConstVar.SNum.ToString
 			Else
-				sConstVarNum = objdefNum1.SNum.ToString(msResultFormat)
+				sNewValue = objConstVar.SNum.ToString(msResultFormat)
 			End If
 		End If
 
 		If mobjConstVarList.ContainsKey(sConstVarName) Then
-			objresultnum1 = mobjConstVarList.Item(sConstVarName)
+			objOldConstVar = mobjConstVarList.Item(sConstVarName)
 			If msResultFormat = "" Then
-				sConstVarName2 = objresultnum1.SNum.ToString
+				sOldValue = objOldConstVar.SNum.ToString
 			Else
-				sConstVarName2 = objresultnum1.SNum.ToString(msResultFormat)
+				sOldValue = objOldConstVar.SNum.ToString(msResultFormat)
 			End If
 
 			' An unchanged value keeps the text it was loaded with, so the next save rewrites the
 			' file entry unchanged.
-			If objdefNum1.SNum <> objresultnum1.SNum Then
-				objdefNum1.SavedValue = Nothing
+			If objConstVar.SNum <> objOldConstVar.SNum Then
+				objConstVar.SavedValue = Nothing
 			Else
-				objdefNum1.SavedValue = objresultnum1.SavedValue
+				objConstVar.SavedValue = objOldConstVar.SavedValue
 			End If
-			mobjConstVarList.Item(sConstVarName) = objdefNum1
-			System.Console.WriteLine("Constant variable ""{0}"" Is updated to new value. value is from {1} to {2}.", sConstVarName, sConstVarName2, sConstVarNum)
+			mobjConstVarList.Item(sConstVarName) = objConstVar
+			System.Console.WriteLine("Constant variable ""{0}"" Is updated to new value. value is from {1} to {2}.", sConstVarName, sOldValue, sNewValue)
 		Else
-			mobjConstVarList.Add(sConstVarName, objdefNum1)
-			System.Console.WriteLine("Constant variable ""{0}"" is registered. value is {1}. ", sConstVarName, sConstVarNum)
+			mobjConstVarList.Add(sConstVarName, objConstVar)
+			System.Console.WriteLine("Constant variable ""{0}"" is registered. value is {1}. ", sConstVarName, sNewValue)
 		End If
 
 		Return True
@@ -2430,15 +2430,13 @@ Partial Friend Class clsmtCalc
 	Private Function ParseFunctionCommand(rngFuncDefNameTrim As stRange, nPosEqual As Integer, nPosBracketStaInNameStr As Integer) As Boolean
 		Dim n As Boolean
 
-		'------------------------------:-----------------------
 		Dim bIsFunctionErase As Boolean = False
-		'------------------:::---------
 
 		Dim nPosBracket1 As Integer
 
-		Dim objResult2 As clsFunctionDef.clsContentWithSavedValue
+		Dim objOldContent As clsFunctionDef.clsContentWithSavedValue
 		Dim objFuncDef As clsFunctionDef
-		Dim objResult1 As clsFunctionDef.clsContentWithSavedValue
+		Dim objNewContent As clsFunctionDef.clsContentWithSavedValue
 
 		Dim rngEqual As New stRange(nPosEqual + 1, Me.msLine.Length - 1, msLine)
 		Dim rngResult As New stRange
@@ -2452,8 +2450,8 @@ Partial Friend Class clsmtCalc
 			End If
 		End If
 
-		Dim rngArgSta As stRange
-		Dim rngArgEnd As stRange
+		Dim rngName As stRange
+		Dim rngNameTrim As stRange
 		Dim sFuncBody As String
 		Dim stBracket1 As New stBracketInfo
 		stBracket1.Init()
@@ -2469,13 +2467,13 @@ Partial Friend Class clsmtCalc
 			Return False
 		End If
 
-		rngArgSta = New stRange(rngFuncDefNameTrim.nSta, nPosBracket1 - 1, msLine)
+		rngName = New stRange(rngFuncDefNameTrim.nSta, nPosBracket1 - 1, msLine)
 
-		rngArgEnd = New stRange
-		n = SkipSpace2(rngArgSta, rngArgEnd)
+		rngNameTrim = New stRange
+		n = SkipSpace2(rngName, rngNameTrim)
 
 		objFuncDef = New clsFunctionDef()
-		objFuncDef.msName = rngArgEnd.ToString()
+		objFuncDef.msName = rngNameTrim.ToString()
 
 		Dim rngArgs As New stRange(stBracket1.nPosContent, stBracket1.nPosContentEnd, msLine)
 		GetArgsWhenRegister(rngArgs, objFuncDef)
@@ -2506,15 +2504,15 @@ Partial Friend Class clsmtCalc
 			End If
 		End If
 
-		Dim sAryGetter As String = objFuncDef.GetFuncArgExpression
-		objResult2 = mobjFuncList(objFuncDef)
+		Dim sArgExpression As String = objFuncDef.GetFuncArgExpression
+		objOldContent = mobjFuncList(objFuncDef)
 		If bIsFunctionErase = True Then
-			If objResult2 Is Nothing Then
-				System.Console.WriteLine("function ""{0}{1}"" is not un-registered because it is not registerd. ( argument count NG?) > . ", objFuncDef.msName, sAryGetter)
+			If objOldContent Is Nothing Then
+				System.Console.WriteLine("function ""{0}{1}"" is not un-registered because it is not registerd. ( argument count NG?) > . ", objFuncDef.msName, sArgExpression)
 				Return True
 			Else
 				mobjFuncList.Remove(objFuncDef)
-				System.Console.WriteLine("function ""{0}{1}"" is un-registered. Old Value was ""{2}"" . ", objFuncDef.msName, sAryGetter, objResult2.Content)
+				System.Console.WriteLine("function ""{0}{1}"" is un-registered. Old Value was ""{2}"" . ", objFuncDef.msName, sArgExpression, objOldContent.Content)
 				Return True
 			End If
 		End If
@@ -2523,17 +2521,17 @@ Partial Friend Class clsmtCalc
 		sFuncBody = rngEqual.ToString
 		' The body is kept as raw text after "=", including leading blanks, and is evaluated only
 		' when called.
-		objResult1 = New clsFunctionDef.clsContentWithSavedValue
-		objResult1.Content = sFuncBody
-		objResult1.SavedValue = Nothing
+		objNewContent = New clsFunctionDef.clsContentWithSavedValue
+		objNewContent.Content = sFuncBody
+		objNewContent.SavedValue = Nothing
 
-		If objResult2 Is Nothing = False Then
-			mobjFuncList(objFuncDef) = objResult1
-			System.Console.WriteLine("function ""{0}{1}"" is update-registered. old value was ""{2}"". new value is ""{3}"" . ", objFuncDef.msName, sAryGetter, objResult2.Content, mobjFuncList.Item(objFuncDef).Content)
+		If objOldContent Is Nothing = False Then
+			mobjFuncList(objFuncDef) = objNewContent
+			System.Console.WriteLine("function ""{0}{1}"" is update-registered. old value was ""{2}"". new value is ""{3}"" . ", objFuncDef.msName, sArgExpression, objOldContent.Content, mobjFuncList.Item(objFuncDef).Content)
 
 		Else
-			mobjFuncList.Add(objFuncDef, objResult1)
-			System.Console.WriteLine("function ""{0}"" is registered . > {0}{1} = ""{2}"" .", objFuncDef.msName, sAryGetter, mobjFuncList.Item(objFuncDef).Content)
+			mobjFuncList.Add(objFuncDef, objNewContent)
+			System.Console.WriteLine("function ""{0}"" is registered . > {0}{1} = ""{2}"" .", objFuncDef.msName, sArgExpression, mobjFuncList.Item(objFuncDef).Content)
 		End If
 
 		Return True
@@ -2548,10 +2546,10 @@ Partial Friend Class clsmtCalc
 
 		Dim n As Boolean
 		Dim cOpe As Char
-		Dim nCation As Integer
+		Dim nBangCount As Integer
 
 		Dim rngNum As New stRange(nPosValueSta, nPosValueEnd, msLine)
-		nCation = 0
+		nBangCount = 0
 		If rngNum.nEnd < rngNum.nSta Then
 			System.Console.WriteLine("Program Error! not found any number/var/func in {0} ""{1}"" from posFrom:{2} to posTo:{3}. posTo > posFrom.", clsFunctionDef.GetFuncName(currentFunc), msLine, rngNum.nSta, rngNum.nEnd)
 			Return False
@@ -2574,7 +2572,7 @@ Partial Friend Class clsmtCalc
 		If msLine.Chars(rngSkipStaNum.nEnd) = "!"c Then
 			Do
 				rngSkipStaNum.nEnd -= 1
-				nCation += 1
+				nBangCount += 1
 				If rngSkipStaNum.nEnd < rngSkipStaNum.nSta OrElse rngSkipStaNum.nEnd < 0 Then
 					System.Console.WriteLine("not found any number before ""!"" . > {0} ", clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(rngSkipStaNum.nSta))
 					Return False
@@ -2586,8 +2584,8 @@ Partial Friend Class clsmtCalc
 
 		cOpe = msLine.Chars(rngSkipStaNum.nSta)
 		Dim sNamecheck As String
-		Dim objFuncRes As clsStringNumber
-		Dim objVarRes As clsConstVarDef.clsSNumWithSavedValue
+		Dim objArgValue As clsStringNumber
+		Dim objConstVar As clsConstVarDef.clsSNumWithSavedValue
 		' Only text whose first character can start a name is looked up. A name that is not found
 		' is still tried as a number below.
 		If clsFunctionDef.IsFuncNameLetter(cOpe, 0) Then
@@ -2595,34 +2593,34 @@ Partial Friend Class clsmtCalc
 			' Parameters are checked before globals, so a parameter hides a global with the same
 			' name and no warning is given.
 			If currentFunc Is Nothing = False Then
-				objFuncRes = currentFunc.GetValueFromArgs(sNamecheck)
-				If objFuncRes Is Nothing = False Then
-					objResult = objFuncRes.Clone
-					If nCation > 0 Then
-						objResult = Getfactorial(objResult, nCation)
+				objArgValue = currentFunc.GetValueFromArgs(sNamecheck)
+				If objArgValue Is Nothing = False Then
+					objResult = objArgValue.Clone
+					If nBangCount > 0 Then
+						objResult = GetFactorial(objResult, nBangCount)
 					End If
 					Return True
 				End If
 			End If
-			objVarRes = Me.mobjConstVarList(sNamecheck)
-			If objVarRes Is Nothing = False Then
-				objResult = objVarRes.SNum.Clone
-				If nCation > 0 Then
-					objResult = Getfactorial(objResult, nCation)
+			objConstVar = Me.mobjConstVarList(sNamecheck)
+			If objConstVar Is Nothing = False Then
+				objResult = objConstVar.SNum.Clone
+				If nBangCount > 0 Then
+					objResult = GetFactorial(objResult, nBangCount)
 				End If
 				Return True
 			End If
 		End If
 
-		Dim sNum1stBracket2 As String
-		sNum1stBracket2 = rngSkipStaNum.ToString
-		n = objResult.SetStringNum2(sNum1stBracket2)
+		Dim sNum As String
+		sNum = rngSkipStaNum.ToString
+		n = objResult.SetStringNum2(sNum)
 		If n = False Then
-			System.Console.WriteLine("Unrecognized number. > {0}", clsFunctionDef.GetFuncName(currentFunc) & sNum1stBracket2)
+			System.Console.WriteLine("Unrecognized number. > {0}", clsFunctionDef.GetFuncName(currentFunc) & sNum)
 			Return False
 		End If
-		If nCation > 0 Then
-			objResult = Getfactorial(objResult, nCation)
+		If nBangCount > 0 Then
+			objResult = GetFactorial(objResult, nBangCount)
 		End If
 		Return True
 	End Function
@@ -2636,9 +2634,9 @@ Partial Friend Class clsmtCalc
 										nParseSta As Integer, nParseEnd As Integer, ByRef stBracketInfo As stBracketInfo) As Boolean
 		stBracketInfo.nPosBracket1 = nBracketSta
 
-		Dim sNum2 As String = Nothing
-		Dim nBracketStaPos As Integer
-		Dim n As Integer
+		Dim sBracketPair As String = Nothing
+		Dim nBracketEndPos As Integer
+		Dim nPos As Integer
 		'-------------------------------------------------------------------------------------------------
 		Dim bIsNumBraket As Boolean = False
 		If nBracketSta > nParseSta Then
@@ -2658,31 +2656,31 @@ Partial Friend Class clsmtCalc
 		End If
 
 		' //-----------------------------------------------------------------------------------------------
-		sNum2 = Nothing
+		sBracketPair = Nothing
 		Select Case msLine(nBracketSta)
 			Case "("c
-				sNum2 = "()"
+				sBracketPair = "()"
 			Case "{"c
-				sNum2 = "{}"
+				sBracketPair = "{}"
 			Case "["c
-				sNum2 = "[]"
+				sBracketPair = "[]"
 			Case Else
 				System.Console.WriteLine("un-paired bracket : {0}. ", clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nBracketSta, nParseEnd - nBracketSta + 1))
 				Return False
 		End Select
-		nBracketStaPos = nBracketSta + 1
+		nBracketEndPos = nBracketSta + 1
 		Dim nNestCount As Integer = 0
 
 		Do
-			n = msLine.IndexOfAny("(){}[]", nBracketStaPos, nParseEnd - nBracketStaPos + 1)
-			If n < 0 Then
-				System.Console.WriteLine("not found bracket ""{0}"": > {1}. ", sNum2.Chars(1), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nBracketSta, nParseEnd - nBracketSta + 1))
+			nPos = msLine.IndexOfAny("(){}[]", nBracketEndPos, nParseEnd - nBracketEndPos + 1)
+			If nPos < 0 Then
+				System.Console.WriteLine("not found bracket ""{0}"": > {1}. ", sBracketPair.Chars(1), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nBracketSta, nParseEnd - nBracketSta + 1))
 				Return False
 			End If
 			' Every bracket kind changes the depth, and the depth starts at 0. The closing bracket
 			' that takes it to -1 is the match. Example: in "(1+[2])" the "[" goes to 1, "]" to 0
 			' and ")" to -1.
-			If msLine.Chars(n) = "("c Or msLine.Chars(n) = "{"c Or msLine.Chars(n) = "["c Then
+			If msLine.Chars(nPos) = "("c Or msLine.Chars(nPos) = "{"c Or msLine.Chars(nPos) = "["c Then
 				nNestCount += 1
 			Else
 				nNestCount -= 1
@@ -2691,24 +2689,24 @@ Partial Friend Class clsmtCalc
 			If nNestCount < 0 Then
 				' Only the bracket at depth -1 must be the same kind as the opening one, so "( ]"
 				' is reported as unmatched.
-				If msLine.Chars(n) <> sNum2.Chars(1) Then
-					System.Console.WriteLine("un matched bracket From ""{0}"" vs To ""{1}"": > {2}. ", sNum2.Chars(0), msLine.Chars(n), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nBracketSta, nParseEnd - nBracketSta + 1))
+				If msLine.Chars(nPos) <> sBracketPair.Chars(1) Then
+					System.Console.WriteLine("un matched bracket From ""{0}"" vs To ""{1}"": > {2}. ", sBracketPair.Chars(0), msLine.Chars(nPos), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nBracketSta, nParseEnd - nBracketSta + 1))
 					Return False
 
 				End If
-				nBracketStaPos = n
+				nBracketEndPos = nPos
 				Exit Do
 			End If
-			nBracketStaPos = n + 1
+			nBracketEndPos = nPos + 1
 		Loop While True
 
 		' A plain bracket has tag length 1. Content runs from just after the opening bracket to
 		' just before the closing one.
 		stBracketInfo.nPosContent = nBracketSta + 1
-		stBracketInfo.nPosContentEnd = nBracketStaPos - 1
-		stBracketInfo.nPosBracket2 = nBracketStaPos
+		stBracketInfo.nPosContentEnd = nBracketEndPos - 1
+		stBracketInfo.nPosBracket2 = nBracketEndPos
 		stBracketInfo.nBracketLength = 1
-		stBracketInfo.nPosNextParse = nBracketStaPos + 1
+		stBracketInfo.nPosNextParse = nBracketEndPos + 1
 
 		Return True
 
@@ -2724,30 +2722,30 @@ Partial Friend Class clsmtCalc
 		Dim b As Boolean
 		Dim bIsNumBraket As Boolean = False
 
-		Dim nLastBracketEnd As Char
-		Dim nPosFactLast As Integer
-		Dim nPosFactTop As Integer
-		Dim n, nCheckArgs, c3 As Integer
+		Dim cEndBracket As Char
+		Dim nPosTagLast As Integer
+		Dim nPosTagTop As Integer
+		Dim n, nPosNameEnd, nPosFound As Integer
 
 		If nBracketSta <= 0 Then
 		Else
 			If msLine(nBracketSta - 1) = "_"c Then
-				nPosFactTop = nBracketSta - 2
-				nPosFactLast = nPosFactTop
-				If nPosFactTop < 0 Then
+				nPosTagTop = nBracketSta - 2
+				nPosTagLast = nPosTagTop
+				If nPosTagTop < 0 Then
 					System.Console.WriteLine("Top bracket _{0} is numbered-bracket, but has no number . > {1} ", msLine.Chars(nBracketSta), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nBracketSta, nParseEnd - nBracketSta + 1))
 					Return False
 				End If
-				If Char.IsDigit(msLine.Chars(nPosFactTop)) = False Then
+				If Char.IsDigit(msLine.Chars(nPosTagTop)) = False Then
 					System.Console.WriteLine("numbered bracket has no number . > {0} ", clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nBracketSta, nParseEnd - nBracketSta + 1))
 					Return False
 				End If
 				bIsNumBraket = True
-				For n = nPosFactTop - 1 To 0 Step -1
+				For n = nPosTagTop - 1 To 0 Step -1
 					If Char.IsDigit(msLine.Chars(n)) = False Then
 						Exit For
 					End If
-					nPosFactTop = n
+					nPosTagTop = n
 				Next
 
 			End If
@@ -2759,25 +2757,25 @@ Partial Friend Class clsmtCalc
 				' shortest tag. It takes the first split where a function of that name exists (or
 				' a function is being registered) and the matching numbered closing appears later
 				' in the range.
-				Dim FdefVarsCheck As New clsFunctionDef
-				Dim stmp As String
-				Dim sNumBracketIn() As String
-				nCheckArgs = nBracketSta - 3
-				If nCheckArgs >= 0 Then
+				Dim objFuncDefCheck As New clsFunctionDef
+				Dim sTmp As String
+				Dim sEndBracketsIn() As String
+				nPosNameEnd = nBracketSta - 3
+				If nPosNameEnd >= 0 Then
 					' While ArgMatchOff is True, the function comparers match on name alone, so
 					' ContainsKey finds a function with any argument count. The loop below leaves
 					' only through Exit Do or Loop Until, so the reset after it always runs.
 					clsFunctionDef.ArgMatchOff = True
 					Do
-						If nCheckArgs < nPosFactTop OrElse nCheckArgs = nParseSta Then
+						If nPosNameEnd < nPosTagTop OrElse nPosNameEnd = nParseSta Then
 							Exit Do
 						End If
 
 						b = False
 						If stBracketInfo.bFuncRegister = False Then
-							stmp = msLine.Substring(nParseSta, nCheckArgs - nParseSta + 1)
-							FdefVarsCheck.msName = stmp.Trim(CChar(" "))
-							If mobjFuncList.ContainsKey(FdefVarsCheck) Then
+							sTmp = msLine.Substring(nParseSta, nPosNameEnd - nParseSta + 1)
+							objFuncDefCheck.msName = sTmp.Trim(CChar(" "))
+							If mobjFuncList.ContainsKey(objFuncDefCheck) Then
 								b = True
 							End If
 						Else
@@ -2786,145 +2784,145 @@ Partial Friend Class clsmtCalc
 						End If
 
 						If b = True Then
-							stmp = msLine.Substring(nCheckArgs + 1, nPosFactLast - nCheckArgs)
+							sTmp = msLine.Substring(nPosNameEnd + 1, nPosTagLast - nPosNameEnd)
 
-							sNumBracketIn = Nothing
-							GetEndBracketPosWithNum_GetNumberedEndBrackets(stmp, nBracketSta, sNumBracketIn)
+							sEndBracketsIn = Nothing
+							GetEndBracketPosWithNum_GetNumberedEndBrackets(sTmp, nBracketSta, sEndBracketsIn)
 
-							c3 = msLine.IndexOf(sNumBracketIn(0), nBracketSta + 1, nParseEnd - nBracketSta - 1 + 1)
-							If c3 >= 0 Then
-								nPosFactTop = nCheckArgs + 1
+							nPosFound = msLine.IndexOf(sEndBracketsIn(0), nBracketSta + 1, nParseEnd - nBracketSta - 1 + 1)
+							If nPosFound >= 0 Then
+								nPosTagTop = nPosNameEnd + 1
 								Exit Do
 							End If
 
-							c3 = msLine.IndexOf(sNumBracketIn(1), nBracketSta + 1, nParseEnd - nBracketSta - 1 + 1)
-							If c3 >= 0 Then
-								nPosFactTop = nCheckArgs + 1
+							nPosFound = msLine.IndexOf(sEndBracketsIn(1), nBracketSta + 1, nParseEnd - nBracketSta - 1 + 1)
+							If nPosFound >= 0 Then
+								nPosTagTop = nPosNameEnd + 1
 								Exit Do
 							End If
 						End If
 
-						nCheckArgs -= 1
-					Loop Until nCheckArgs < 0 Or nCheckArgs < nParseSta
+						nPosNameEnd -= 1
+					Loop Until nPosNameEnd < 0 Or nPosNameEnd < nParseSta
 					clsFunctionDef.ArgMatchOff = False
 				End If
 
-				stBracketInfo.nPosBracket1 = nPosFactTop
+				stBracketInfo.nPosBracket1 = nPosTagTop
 				' The tag length covers the digits, "_" and the bracket. For "12_(" with "(" at
-				' index 5, nPosFactTop is 2 and the length is 5 - 2 + 1 = 4.
-				stBracketInfo.nBracketLength = nBracketSta - nPosFactTop + 1
+				' index 5, nPosTagTop is 2 and the length is 5 - 2 + 1 = 4.
+				stBracketInfo.nBracketLength = nBracketSta - nPosTagTop + 1
 			End If
 		End If
 
 		If bIsNumBraket Then
 		Else
-			nPosFactTop = nBracketSta + 2
-			nPosFactLast = nPosFactTop
-			If nPosFactLast >= msLine.Length Then
+			nPosTagTop = nBracketSta + 2
+			nPosTagLast = nPosTagTop
+			If nPosTagLast >= msLine.Length Then
 				System.Console.WriteLine("last bracket ""{0}_"" is numbered bracket, but has no number . > {1} ", msLine.Chars(nBracketSta), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nBracketSta, nParseEnd - nBracketSta + 1))
 				Return False
 
 			End If
-			If Char.IsDigit(msLine.Chars(nPosFactLast)) = False Then
+			If Char.IsDigit(msLine.Chars(nPosTagLast)) = False Then
 				System.Console.WriteLine("numbered bracket has no number . > {0} ", clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nBracketSta, nParseEnd - nBracketSta + 1))
 				Return False
 			End If
 
-			For n = nPosFactLast + 1 To msLine.Length - 1
+			For n = nPosTagLast + 1 To msLine.Length - 1
 				If Char.IsDigit(msLine.Chars(n)) = False Then
 					Exit For
 				End If
-				nPosFactLast = n
+				nPosTagLast = n
 			Next
 
 			stBracketInfo.nPosBracket1 = nBracketSta
 			' Suffix form: for "(_12" with "(" at index 5 and the last digit at 8, the length is 8
 			' - 5 + 1 = 4. nPosContent then starts right after the "2".
-			stBracketInfo.nBracketLength = nPosFactLast - nBracketSta + 1
+			stBracketInfo.nBracketLength = nPosTagLast - nBracketSta + 1
 		End If
 
 		stBracketInfo.nPosContent = stBracketInfo.nPosBracket1 + stBracketInfo.nBracketLength
 
-		Dim sNum3 As String = msLine.Substring(nPosFactTop, nPosFactLast - nPosFactTop + 1)
+		Dim sTag As String = msLine.Substring(nPosTagTop, nPosTagLast - nPosTagTop + 1)
 
-		Dim sNumBracket() As String = Nothing
-		GetEndBracketPosWithNum_GetNumberedEndBrackets(sNum3, nBracketSta, sNumBracket)
+		Dim sEndBrackets() As String = Nothing
+		GetEndBracketPosWithNum_GetNumberedEndBrackets(sTag, nBracketSta, sEndBrackets)
 
 		'-------------------------------------------------------------------------------------------------
 
-		Dim c_from As Integer = stBracketInfo.nPosContent
+		Dim nPosFrom As Integer = stBracketInfo.nPosContent
 		Dim nNestCount As Integer = 0
-		Dim nTmpPos As Integer
+		Dim nPosBracket As Integer
 
 		' Matching still goes by nesting depth. The tag is checked only around the closing bracket
 		' that brings the depth below zero, so plain brackets may nest inside a numbered pair, as
 		' in "1_((2))_1".
-		nLastBracketEnd = GetEndBracketPosWithNum_GetEndBracketSymbol(nBracketSta)
+		cEndBracket = GetEndBracketPosWithNum_GetEndBracketSymbol(nBracketSta)
 		Do
 
-			nTmpPos = msLine.IndexOfAny("(){}[]", c_from, nParseEnd - c_from + 1)
-			If nTmpPos < 0 Then
-				System.Console.WriteLine("not found bracket ""{0}"" after ""{1}"" start-bracket. : > {2}. ", nLastBracketEnd, msLine(nBracketSta), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nBracketSta, nParseEnd - nBracketSta + 1))
+			nPosBracket = msLine.IndexOfAny("(){}[]", nPosFrom, nParseEnd - nPosFrom + 1)
+			If nPosBracket < 0 Then
+				System.Console.WriteLine("not found bracket ""{0}"" after ""{1}"" start-bracket. : > {2}. ", cEndBracket, msLine(nBracketSta), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nBracketSta, nParseEnd - nBracketSta + 1))
 				Return False
 			End If
 
-			If msLine.Chars(nTmpPos) <> nLastBracketEnd AndAlso (msLine.Chars(nTmpPos) = "("c OrElse msLine.Chars(nTmpPos) = "{"c OrElse msLine.Chars(nTmpPos) = "["c) Then
+			If msLine.Chars(nPosBracket) <> cEndBracket AndAlso (msLine.Chars(nPosBracket) = "("c OrElse msLine.Chars(nPosBracket) = "{"c OrElse msLine.Chars(nPosBracket) = "["c) Then
 				nNestCount += 1
 			Else
 				nNestCount -= 1
 			End If
 
 			If nNestCount < 0 Then
-				If msLine.Chars(nTmpPos) <> nLastBracketEnd Then
-					System.Console.WriteLine("un matched bracket From ""{0}"" vs To ""{1}"": > {2}. ", nLastBracketEnd, msLine.Chars(nTmpPos), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nBracketSta, nParseEnd - nBracketSta + 1))
+				If msLine.Chars(nPosBracket) <> cEndBracket Then
+					System.Console.WriteLine("un matched bracket From ""{0}"" vs To ""{1}"": > {2}. ", cEndBracket, msLine.Chars(nPosBracket), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nBracketSta, nParseEnd - nBracketSta + 1))
 					Return False
 				End If
 
-				c_from = nTmpPos
+				nPosFrom = nPosBracket
 				Exit Do
 			End If
-			c_from = nTmpPos + 1
+			nPosFrom = nPosBracket + 1
 		Loop While True
 
 		b = False
 		Dim sNumCheck As String
 		' When the tag-length window starting at the closing bracket would run past the line end,
 		' only the "12_)" closing form can fit, so only that form is checked.
-		If c_from + stBracketInfo.nBracketLength - 1 > msLine.Length - 1 Then
-			sNumCheck = msLine.Substring(c_from - stBracketInfo.nBracketLength + 1, stBracketInfo.nBracketLength)
-			If sNumCheck <> sNumBracket(0) Then
-				System.Console.WriteLine("not found numbered-end-bracket ""{0}"". > {1}. ", sNumBracket(0), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(c_from - stBracketInfo.nBracketLength + 1))
+		If nPosFrom + stBracketInfo.nBracketLength - 1 > msLine.Length - 1 Then
+			sNumCheck = msLine.Substring(nPosFrom - stBracketInfo.nBracketLength + 1, stBracketInfo.nBracketLength)
+			If sNumCheck <> sEndBrackets(0) Then
+				System.Console.WriteLine("not found numbered-end-bracket ""{0}"". > {1}. ", sEndBrackets(0), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nPosFrom - stBracketInfo.nBracketLength + 1))
 				Return False
 			End If
-			stBracketInfo.nPosBracket2 = c_from - stBracketInfo.nBracketLength + 1
+			stBracketInfo.nPosBracket2 = nPosFrom - stBracketInfo.nBracketLength + 1
 			stBracketInfo.nPosContentEnd = stBracketInfo.nPosBracket2 - 1
-			stBracketInfo.nPosNextParse = c_from + stBracketInfo.nBracketLength
+			stBracketInfo.nPosNextParse = nPosFrom + stBracketInfo.nBracketLength
 
 			Return True
 
 		End If
 
-		sNumCheck = msLine.Substring(c_from, stBracketInfo.nBracketLength)
+		sNumCheck = msLine.Substring(nPosFrom, stBracketInfo.nBracketLength)
 		' A ")_12" closing starts at the bracket, so parsing resumes after the whole tag. A "12_)"
-		' closing ends at the bracket, so parsing resumes at c_from + 1.
-		If sNumCheck = sNumBracket(1) Then
-			stBracketInfo.nPosBracket2 = c_from
+		' closing ends at the bracket, so parsing resumes at nPosFrom + 1.
+		If sNumCheck = sEndBrackets(1) Then
+			stBracketInfo.nPosBracket2 = nPosFrom
 			stBracketInfo.nPosContentEnd = stBracketInfo.nPosBracket2 - 1
-			stBracketInfo.nPosNextParse = c_from + stBracketInfo.nBracketLength
+			stBracketInfo.nPosNextParse = nPosFrom + stBracketInfo.nBracketLength
 		Else
-			If c_from - stBracketInfo.nBracketLength + 1 < 0 Then
-				System.Console.WriteLine("not found numbered-end-bracket ""{0}"". > {1}. ", sNumBracket(0), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(c_from - stBracketInfo.nBracketLength + 1))
+			If nPosFrom - stBracketInfo.nBracketLength + 1 < 0 Then
+				System.Console.WriteLine("not found numbered-end-bracket ""{0}"". > {1}. ", sEndBrackets(0), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nPosFrom - stBracketInfo.nBracketLength + 1))
 				Return False
 			End If
-			sNumCheck = msLine.Substring(c_from - stBracketInfo.nBracketLength + 1, stBracketInfo.nBracketLength)
+			sNumCheck = msLine.Substring(nPosFrom - stBracketInfo.nBracketLength + 1, stBracketInfo.nBracketLength)
 
-			If sNumCheck <> sNumBracket(0) Then
-				System.Console.WriteLine("not found numbered-end-bracket ""{0}"". > {1}. ", sNumBracket(0), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(c_from - stBracketInfo.nBracketLength + 1))
+			If sNumCheck <> sEndBrackets(0) Then
+				System.Console.WriteLine("not found numbered-end-bracket ""{0}"". > {1}. ", sEndBrackets(0), clsFunctionDef.GetFuncName(currentFunc) & msLine.Substring(nPosFrom - stBracketInfo.nBracketLength + 1))
 				Return False
 			End If
-			stBracketInfo.nPosBracket2 = c_from - stBracketInfo.nBracketLength + 1
+			stBracketInfo.nPosBracket2 = nPosFrom - stBracketInfo.nBracketLength + 1
 			stBracketInfo.nPosContentEnd = stBracketInfo.nPosBracket2 - 1
-			stBracketInfo.nPosNextParse = c_from + 1
+			stBracketInfo.nPosNextParse = nPosFrom + 1
 		End If
 
 		Return True
@@ -3117,15 +3115,15 @@ Partial Friend Class clsmtCalc
 		' exponents give 1.
 		If objBase = 1 Or objPow <= 0 Then
 		Else
-			Dim objCaunt As clsStringNumber = objPow.Clone
+			Dim objCount As clsStringNumber = objPow.Clone
 			' The loop count is capped at 1000 multiplications, with a warning.
-			If objCaunt > 1000 Then
+			If objCount > 1000 Then
 				System.Console.WriteLine("warning : Pow operation(num**num,num^num) is automatically limitted To 1000 loop.")
-				objCaunt.SetLong(1000)
+				objCount.SetLong(1000)
 			End If
-			Do While objCaunt > 0
+			Do While objCount > 0
 				objRet *= objBase
-				objCaunt -= 1
+				objCount -= 1
 			Loop
 		End If
 		Return objRet
@@ -3134,21 +3132,21 @@ Partial Friend Class clsmtCalc
 	''' Multiplies n, n-k, n-2k and so on while the factor stays above 1, where k is the number of
 	''' "!". Examples: 5! = 120, 8!! = 8*6*4*2 = 384, and 10 with seven "!" = 10*3 = 30.
 	''' </summary>
-	Private Function Getfactorial(objSNum As clsStringNumber, nCationCount As Integer) As clsStringNumber
+	Private Function GetFactorial(objSNum As clsStringNumber, nBangCount As Integer) As clsStringNumber
 
 		Dim objRet As New clsStringNumber(1)
 		' Values of 1 or less, including negatives, give 1.
 		If objSNum <= 1 Then
 		Else
-			Dim objCaunt As clsStringNumber = objSNum.Clone
+			Dim objCount As clsStringNumber = objSNum.Clone
 			' The start value is capped at 1000, with a warning.
-			If objCaunt > 1000 Then
+			If objCount > 1000 Then
 				System.Console.WriteLine("warning : factorial(number!) operation is automatically limitted To 1000 loop.")
-				objCaunt.SetLong(1000)
+				objCount.SetLong(1000)
 			End If
-			Do While objCaunt > 1
-				objRet *= objCaunt
-				objCaunt -= nCationCount
+			Do While objCount > 1
+				objRet *= objCount
+				objCount -= nBangCount
 			Loop
 		End If
 		Return objRet
@@ -3164,9 +3162,9 @@ Partial Friend Class clsmtCalc
 		' Splits into at most three words. One word shows the switch, two words change a switch or
 		' save, and three words set a number. The input is lowercased, so the keywords are
 		' case-insensitive.
-		Dim a1() As String = sLineLo.Trim(CChar(" ")).Split(New Char() {" "c, ControlChars.Tab}, 3, System.StringSplitOptions.RemoveEmptyEntries)
+		Dim sWords() As String = sLineLo.Trim(CChar(" ")).Split(New Char() {" "c, ControlChars.Tab}, 3, System.StringSplitOptions.RemoveEmptyEntries)
 
-		If a1.Length = 1 Then
+		If sWords.Length = 1 Then
 			If clsIniRW.WritePermitted = True Then
 				System.Console.WriteLine("Now save switch is ""on"". ")
 				Return True
@@ -3175,26 +3173,26 @@ Partial Friend Class clsmtCalc
 				Return True
 			End If
 		End If
-		If a1.Length = 2 Then
-			If a1(1) = "on" Then
+		If sWords.Length = 2 Then
+			If sWords(1) = "on" Then
 				clsIniRW.WritePermitted = True
 				System.Console.WriteLine("save switch is to ""on"". save to .ini are not passed.")
 				Return True
-			ElseIf a1(1) = "off" Then
+			ElseIf sWords(1) = "off" Then
 				clsIniRW.WritePermitted = False
 				System.Console.WriteLine("save switch is to ""off"". any save to .ini are not blocked.")
 				Return True
-			ElseIf a1(1) = "reset" Or a1(1) = "r" Then
+			ElseIf sWords(1) = "reset" Or sWords(1) = "r" Then
 				clsIniRW.DeleteFiles()
 				System.Console.WriteLine("delete aceppted.")
 				Return True
-			ElseIf a1(1) = "linecharcount" Then
+			ElseIf sWords(1) = "linecharcount" Then
 				System.Console.WriteLine("one line character max count is {0} . ", clsIniRW.LineStringCount)
 				Return True
-			ElseIf a1(1) = "tab" Then
+			ElseIf sWords(1) = "tab" Then
 				System.Console.WriteLine("tab size is {0} . ", clsIniRW.TabStringCount)
 				Return True
-			ElseIf a1(1) = "saveresult" Or a1(1) = "resultvalue" Then
+			ElseIf sWords(1) = "saveresult" Or sWords(1) = "resultvalue" Then
 				sTmp = "Now variable ""__result"" "
 				sTmp = sTmp & " to save to ini file is """
 				If mbSaveResultValue = True Then
@@ -3210,11 +3208,11 @@ Partial Friend Class clsmtCalc
 
 		End If
 
-		If a1.Length = 3 Then
-			If a1(1) = "linecharcount" Then
-				b = Integer.TryParse(a1(2), nValue)
+		If sWords.Length = 3 Then
+			If sWords(1) = "linecharcount" Then
+				b = Integer.TryParse(sWords(2), nValue)
 				If b = False Then
-					System.Console.WriteLine("unrecognized number ""{0}"" for 1 line count . ", a1(2))
+					System.Console.WriteLine("unrecognized number ""{0}"" for 1 line count . ", sWords(2))
 					Return True
 				End If
 				n = clsIniRW.LineStringCount
@@ -3223,10 +3221,10 @@ Partial Friend Class clsmtCalc
 				Return True
 			End If
 
-			If a1(1) = "tab" Then
-				b = Integer.TryParse(a1(2), nValue)
+			If sWords(1) = "tab" Then
+				b = Integer.TryParse(sWords(2), nValue)
 				If b = False Then
-					System.Console.WriteLine("unrecognized number ""{0}"" for tab size . ", a1(2))
+					System.Console.WriteLine("unrecognized number ""{0}"" for tab size . ", sWords(2))
 					Return True
 				End If
 				n = clsIniRW.TabStringCount
@@ -3235,11 +3233,11 @@ Partial Friend Class clsmtCalc
 				Return True
 			End If
 
-			If a1(1) = "saveresult" Or a1(1) = "resultvalue" Then
-				If a1(2) = "on" Then
+			If sWords(1) = "saveresult" Or sWords(1) = "resultvalue" Then
+				If sWords(2) = "on" Then
 					Me.mbSaveResultValue = True
 					System.Console.WriteLine("Now swich that saves calculation result variable ""__result"" to ini file is  on . ")
-				ElseIf a1(2) = "off" Then
+				ElseIf sWords(2) = "off" Then
 					mbSaveResultValue = False
 					System.Console.WriteLine("Now swich that saves calculation result variable ""__result"" to ini file is  off . ")
 				Else
@@ -3251,7 +3249,7 @@ Partial Friend Class clsmtCalc
 		End If
 
 		' Saving needs exactly two words and the save switch on.
-		If a1.Length <> 2 Then
+		If sWords.Length <> 2 Then
 			System.Console.WriteLine("unknown args .")
 			Return False
 		End If
@@ -3262,15 +3260,15 @@ Partial Friend Class clsmtCalc
 
 		bVars = False
 		bFuncs = False
-		If a1(1) = "a" Or a1(1) = "all" _
-							Or a1(1) = "v" Or a1(1) = "variable" Or a1(1) = "variables" Then
+		If sWords(1) = "a" Or sWords(1) = "all" _
+							Or sWords(1) = "v" Or sWords(1) = "variable" Or sWords(1) = "variables" Then
 
 			bVars = True
 		End If
 
 		' INI_SEC_FUNCTION reads "functions", so this test accepts "save functions".
-		If a1(1) = "a" Or a1(1) = "all" _
-							Or a1(1) = "f" Or a1(1) = "function" Or a1(1) = INI_SEC_FUNCTION Then
+		If sWords(1) = "a" Or sWords(1) = "all" _
+							Or sWords(1) = "f" Or sWords(1) = "function" Or sWords(1) = INI_SEC_FUNCTION Then
 			bFuncs = True
 		End If
 
@@ -3294,30 +3292,30 @@ Partial Friend Class clsmtCalc
 		Dim nI As Integer
 		Dim constValue As clsConstVarDef.clsSNumWithSavedValue
 		Dim sName, sTmp As String
-		Dim sdAryKeys As List(Of String)
-		Dim sdAryVars As List(Of String)
-		Dim sdAryOrder As List(Of String)
+		Dim lstAllKeys As List(Of String)
+		Dim lstKeys As List(Of String)
+		Dim lstValues As List(Of String)
 
-		Dim objVars As List(Of clsConstVarDef.clsSNumWithSavedValue)
+		Dim lstVars As List(Of clsConstVarDef.clsSNumWithSavedValue)
 
 		If bVars Then
-			sdAryKeys = Nothing
-			objVars = Nothing
-			mobjConstVarList.GetAllKeysAndValues(sdAryKeys, objVars)
-			If sdAryKeys Is Nothing Then
-				sdAryKeys = New List(Of String)(0)
-				sdAryVars = New List(Of String)(0)
-				sdAryOrder = New List(Of String)(0)
+			lstAllKeys = Nothing
+			lstVars = Nothing
+			mobjConstVarList.GetAllKeysAndValues(lstAllKeys, lstVars)
+			If lstAllKeys Is Nothing Then
+				lstAllKeys = New List(Of String)(0)
+				lstKeys = New List(Of String)(0)
+				lstValues = New List(Of String)(0)
 			Else
-				sdAryVars = New List(Of String)(sdAryKeys.Count)
-				sdAryOrder = New List(Of String)(sdAryKeys.Count)
-				For i1 As Integer = 0 To sdAryKeys.Count - 1
-					sName = sdAryKeys(i1)
+				lstKeys = New List(Of String)(lstAllKeys.Count)
+				lstValues = New List(Of String)(lstAllKeys.Count)
+				For i1 As Integer = 0 To lstAllKeys.Count - 1
+					sName = lstAllKeys(i1)
 					' "__result" is written only when the saveresult switch is on.
 					If mbSaveResultValue = False AndAlso sName = msSConstVar_Result Then
 						Continue For
 					End If
-					constValue = objVars.Item(i1)
+					constValue = lstVars.Item(i1)
 					' Text read from the ini file is written back as it was. Otherwise the number
 					' is written in the current display format.
 					If constValue.SavedValue IsNot Nothing Then
@@ -3329,53 +3327,51 @@ Partial Friend Class clsmtCalc
 							sTmp = constValue.SNum.ToString(msResultFormat)
 						End If
 					End If
-					sdAryVars.Add(sName)
-					sdAryOrder.Add(sTmp)
+					lstKeys.Add(sName)
+					lstValues.Add(sTmp)
 				Next
 			End If
-			objIniSaver.AddSectionData(INI_SEC_VARIABLE, sdAryVars, sdAryOrder, False)
+			objIniSaver.AddSectionData(INI_SEC_VARIABLE, lstKeys, lstValues, False)
 
 		End If
 
 		If bFuncs Then
-			Dim sdFuncNames As List(Of clsFunctionDef)
+			Dim lstFuncDefs As List(Of clsFunctionDef)
 			Dim objFuncContents As List(Of clsFunctionDef.clsContentWithSavedValue)
-			sdFuncNames = Nothing
+			lstFuncDefs = Nothing
 			objFuncContents = Nothing
-			mobjFuncList.GetAllKeysAndValues(sdFuncNames, objFuncContents)
-			If sdFuncNames Is Nothing Then
-				sdAryOrder = New List(Of String)(0)
-				sdAryVars = New List(Of String)(0)
+			mobjFuncList.GetAllKeysAndValues(lstFuncDefs, objFuncContents)
+			If lstFuncDefs Is Nothing Then
+				lstKeys = New List(Of String)(0)
+				lstValues = New List(Of String)(0)
 			Else
-				sdAryOrder = New List(Of String)(sdFuncNames.Count)
-				sdAryVars = New List(Of String)(sdFuncNames.Count)
+				lstKeys = New List(Of String)(lstFuncDefs.Count)
+				lstValues = New List(Of String)(lstFuncDefs.Count)
 
-				For nI = 0 To sdFuncNames.Count - 1
-					Dim objFuncDef As clsFunctionDef = sdFuncNames(nI)
+				For nI = 0 To lstFuncDefs.Count - 1
+					Dim objFuncDef As clsFunctionDef = lstFuncDefs(nI)
 					' The key is "name( a, b )", or "name()" with no parameters.
 					' GetFuncsFromSecData reads this format back, taking the name as the text
 					' before the first bracket.
-					sTmp = objFuncDef.msName & objFuncDef.GetFuncArgExpression
+					sName = objFuncDef.msName & objFuncDef.GetFuncArgExpression
 
-					sdAryOrder.Add(sTmp)
+					lstKeys.Add(sName)
 					Dim objContent As clsFunctionDef.clsContentWithSavedValue = objFuncContents(nI)
 					If objContent.SavedValue IsNot Nothing Then
-						sName = objContent.SavedValue
+						sTmp = objContent.SavedValue
 					Else
-						sName = objContent.Content
+						sTmp = objContent.Content
 					End If
-					sdAryVars.Add(sName)
+					lstValues.Add(sTmp)
 				Next
 			End If
-			' In both AddSectionData calls the list of key names is the second argument and the
-			' list of values the third, although the local list names are swapped.
-			objIniSaver.AddSectionData(INI_SEC_FUNCTION, sdAryOrder, sdAryVars, False)
+			objIniSaver.AddSectionData(INI_SEC_FUNCTION, lstKeys, lstValues, False)
 
 		End If
 
-		Dim n2 As Boolean
-		n2 = objIniSaver.SaveSection()
-		If n2 = False Then
+		Dim bSaved As Boolean
+		bSaved = objIniSaver.SaveSection()
+		If bSaved = False Then
 			System.Console.WriteLine("saving variable oparation is canceled(may be). ")
 			Return True
 		End If
@@ -3389,25 +3385,25 @@ Partial Friend Class clsmtCalc
 		Dim sLine As String = msLine.ToLower()
 		Dim n As Boolean
 		Dim bVars, bFuncs As Boolean
-		Dim a1() As String = sLine.Trim(CChar(" ")).Split(New Char() {" "c, ControlChars.Tab}, 2, System.StringSplitOptions.RemoveEmptyEntries)
-		If a1.Length <> 2 Then
+		Dim sWords() As String = sLine.Trim(CChar(" ")).Split(New Char() {" "c, ControlChars.Tab}, 2, System.StringSplitOptions.RemoveEmptyEntries)
+		If sWords.Length <> 2 Then
 			System.Console.WriteLine("unknown args .")
 			Return False
 		End If
-		If a1(1) = "default" Or a1(1) = "reset" Then
+		If sWords(1) = "default" Or sWords(1) = "reset" Then
 			System.Console.WriteLine("un coded..")
 			Return True
 		End If
 
 		bVars = False
 		bFuncs = False
-		If a1(1) = "a" Or a1(1) = "all" _
-							Or a1(1) = "v" Or a1(1) = "variable" Or a1(1) = "variables" Then
+		If sWords(1) = "a" Or sWords(1) = "all" _
+							Or sWords(1) = "v" Or sWords(1) = "variable" Or sWords(1) = "variables" Then
 			bVars = True
 		End If
 
-		If a1(1) = "a" Or a1(1) = "all" _
-							Or a1(1) = "f" Or a1(1) = "function" Or a1(1) = INI_SEC_FUNCTION Then
+		If sWords(1) = "a" Or sWords(1) = "all" _
+							Or sWords(1) = "f" Or sWords(1) = "function" Or sWords(1) = INI_SEC_FUNCTION Then
 			bFuncs = True
 		End If
 		If bVars = False And bFuncs = False Then
@@ -3459,12 +3455,12 @@ Partial Friend Class clsmtCalc
 		Dim n As Boolean
 		Dim lstRawKey As List(Of String) = Nothing
 		Dim lstRawValue As List(Of String) = Nothing
-		Dim lstSiteOrdereds As List(Of String) = Nothing
-		For Each st1 As clsIniRW.clsSaveSection.clsSectionData In lstSecDatas
-			If st1.SecNameRaw = INI_SEC_VARIABLE Then
-				lstRawKey = st1.Keys
-				lstRawValue = st1.Values
-				lstSiteOrdereds = st1.ValuesRaw
+		Dim lstValuesRaw As List(Of String) = Nothing
+		For Each objSecData As clsIniRW.clsSaveSection.clsSectionData In lstSecDatas
+			If objSecData.SecNameRaw = INI_SEC_VARIABLE Then
+				lstRawKey = objSecData.Keys
+				lstRawValue = objSecData.Values
+				lstValuesRaw = objSecData.ValuesRaw
 				Exit For
 			End If
 		Next
@@ -3477,15 +3473,15 @@ Partial Friend Class clsmtCalc
 			Return
 		End If
 
-		Dim newconstvar As clsConstVarDef.clsSNumWithSavedValue
+		Dim objConstVar As clsConstVarDef.clsSNumWithSavedValue
 		For i1 As Integer = 0 To lstRawKey.Count - 1
-			newconstvar = New clsConstVarDef.clsSNumWithSavedValue
-			newconstvar.SNum = New clsStringNumber
-			n = newconstvar.SNum.SetStringNum2(lstRawValue(i1))
+			objConstVar = New clsConstVarDef.clsSNumWithSavedValue
+			objConstVar.SNum = New clsStringNumber
+			n = objConstVar.SNum.SetStringNum2(lstRawValue(i1))
 			' The raw text from the file is kept beside the parsed number so a later save can
 			' write it back unchanged.
-			newconstvar.SavedValue = lstSiteOrdereds(i1)
-			mobjConstVarList.Add(lstRawKey(i1), newconstvar)
+			objConstVar.SavedValue = lstValuesRaw(i1)
+			mobjConstVarList.Add(lstRawKey(i1), objConstVar)
 		Next
 	End Sub
 	''' <summary>
@@ -3496,12 +3492,12 @@ Partial Friend Class clsmtCalc
 		Dim n As Boolean
 		Dim lstRawKey As List(Of String) = Nothing
 		Dim lstRawValue As List(Of String) = Nothing
-		Dim lstSiteOrdereds As List(Of String) = Nothing
-		For Each st1 As clsIniRW.clsSaveSection.clsSectionData In lstSecDatas
-			If st1.SecNameRaw = INI_SEC_FUNCTION Then
-				lstRawKey = st1.Keys
-				lstRawValue = st1.Values
-				lstSiteOrdereds = st1.ValuesRaw
+		Dim lstValuesRaw As List(Of String) = Nothing
+		For Each objSecData As clsIniRW.clsSaveSection.clsSectionData In lstSecDatas
+			If objSecData.SecNameRaw = INI_SEC_FUNCTION Then
+				lstRawKey = objSecData.Keys
+				lstRawValue = objSecData.Values
+				lstValuesRaw = objSecData.ValuesRaw
 				Exit For
 			End If
 		Next
@@ -3514,14 +3510,14 @@ Partial Friend Class clsmtCalc
 			Return
 		End If
 
-		Dim ic, nStaPos As Integer
-		Dim newFuncDef As clsFunctionDef
-		Dim newfuncvalue As clsFunctionDef.clsContentWithSavedValue
-		Dim rngReplace As stRange
+		Dim ic, nPosBracket As Integer
+		Dim objFuncDef As clsFunctionDef
+		Dim objContent As clsFunctionDef.clsContentWithSavedValue
+		Dim rngArgs As stRange
 		Dim stBracket1 As stBracketInfo
 
 		For ic = 0 To lstRawKey.Count - 1
-			newFuncDef = New clsFunctionDef
+			objFuncDef = New clsFunctionDef
 			stBracket1 = New stBracketInfo
 			stBracket1.Init()
 			' The key holds parameter names, so a tagged bracket in it needs no existing function.
@@ -3530,24 +3526,24 @@ Partial Friend Class clsmtCalc
 			' GetEndBracketPos and GetArgsWhenRegister read from msLine, so each key is placed
 			' there in turn. msLine holds the last key afterwards.
 			msLine = lstRawKey(ic)
-			nStaPos = msLine.IndexOfAny("({[")
-			If nStaPos < 0 Then
+			nPosBracket = msLine.IndexOfAny("({[")
+			If nPosBracket < 0 Then
 				Continue For
 			End If
 
-			n = GetEndBracketPos(Nothing, nStaPos, 0, msLine.Length - 1, stBracket1)
+			n = GetEndBracketPos(Nothing, nPosBracket, 0, msLine.Length - 1, stBracket1)
 			If n = False Then
 				Continue For
 			End If
 
-			newFuncDef.msName = msLine.Substring(0, stBracket1.nPosBracket1)
-			rngReplace = New stRange(stBracket1.nPosContent, stBracket1.nPosContentEnd, msLine)
-			GetArgsWhenRegister(rngReplace, newFuncDef)
+			objFuncDef.msName = msLine.Substring(0, stBracket1.nPosBracket1)
+			rngArgs = New stRange(stBracket1.nPosContent, stBracket1.nPosContentEnd, msLine)
+			GetArgsWhenRegister(rngArgs, objFuncDef)
 
-			newfuncvalue = New clsFunctionDef.clsContentWithSavedValue
-			newfuncvalue.Content = lstRawValue(ic)
-			newfuncvalue.SavedValue = lstSiteOrdereds(ic)
-			mobjFuncList.Add(newFuncDef, newfuncvalue)
+			objContent = New clsFunctionDef.clsContentWithSavedValue
+			objContent.Content = lstRawValue(ic)
+			objContent.SavedValue = lstValuesRaw(ic)
+			mobjFuncList.Add(objFuncDef, objContent)
 		Next
 
 	End Sub
@@ -3566,13 +3562,13 @@ Partial Friend Class clsmtCalc
 		Dim n As Boolean
 		Dim nI As Integer
 		Dim b As Boolean
-		Dim nI1 As Integer
-		Dim nI2 As Integer
-		Dim nI3 As Boolean
+		Dim nTabCount As Integer
+		Dim nLineCount As Integer
+		Dim bSaveResult As Boolean
 		Dim sTmp As String = ""
 		Dim lstSectionDatas As List(Of clsIniRW.clsSaveSection.clsSectionData)
-		Dim oIniLs As clsIniRW.clsSaveSection_LoadSection
-		Dim oSec As clsIniRW.clsSaveSection.clsSectionData
+		Dim objLoader As clsIniRW.clsSaveSection_LoadSection
+		Dim objSecData As clsIniRW.clsSaveSection.clsSectionData
 
 		' data of inidata.ApplicationConfig
 
@@ -3588,13 +3584,13 @@ Partial Friend Class clsmtCalc
 		End If
 
 
-		oIniLs = New clsIniRW.clsSaveSection_LoadSection
-		oIniLs.AddLoadSectionNameToLoad(INI_SEC_APP)
-		oIniLs.AddLoadSectionNameToLoad(INI_SEC_VARIABLE)
-		oIniLs.AddLoadSectionNameToLoad(INI_SEC_FUNCTION)
+		objLoader = New clsIniRW.clsSaveSection_LoadSection
+		objLoader.AddLoadSectionNameToLoad(INI_SEC_APP)
+		objLoader.AddLoadSectionNameToLoad(INI_SEC_VARIABLE)
+		objLoader.AddLoadSectionNameToLoad(INI_SEC_FUNCTION)
 
 		lstSectionDatas = Nothing
-		n = oIniLs.LoadSections(lstSectionDatas)
+		n = objLoader.LoadSections(lstSectionDatas)
 		If n = False Then
 			Return
 		End If
@@ -3604,27 +3600,27 @@ Partial Friend Class clsmtCalc
 				Exit For
 			End If
 		Next
-		oSec = lstSectionDatas(nI)
+		objSecData = lstSectionDatas(nI)
 
-		If oSec.Keys.Count > 0 Then
-			For nKey As Integer = 0 To oSec.Keys.Count - 1
-				sTmp = oSec.Values(nKey)
-				Select Case oSec.Keys(nKey)
+		If objSecData.Keys.Count > 0 Then
+			For nKey As Integer = 0 To objSecData.Keys.Count - 1
+				sTmp = objSecData.Values(nKey)
+				Select Case objSecData.Keys(nKey)
 					Case INI_KEY_1LINE_CHRCOUNT
-						b = Integer.TryParse(sTmp, nI2)
+						b = Integer.TryParse(sTmp, nLineCount)
 						If b = True Then
-							clsIniRW.LineStringCount = nI2
+							clsIniRW.LineStringCount = nLineCount
 						End If
 
 					Case INI_KEY_TAB_CHRCOUNT
-						b = Integer.TryParse(sTmp, nI1)
+						b = Integer.TryParse(sTmp, nTabCount)
 						If b = True Then
-							clsIniRW.TabStringCount = nI1
+							clsIniRW.TabStringCount = nTabCount
 						End If
 					Case INI_KEY_SAVERESULT
-						b = Boolean.TryParse(sTmp, nI3)
+						b = Boolean.TryParse(sTmp, bSaveResult)
 						If b = True Then
-							mbSaveResultValue = nI3
+							mbSaveResultValue = bSaveResult
 						End If
 
 				End Select

@@ -5,8 +5,8 @@ Module modCalcCnMain
     <STAThread>
     Sub Main(args As String())
         System.Console.WriteLine("Hello, VB!")
-        Dim a As New clsmtCalc
+        Dim objCalc As New clsmtCalc
         ' Arguments pass through unchanged.
-        a.Main2(args)
+        objCalc.Main2(args)
     End Sub
 End Module
