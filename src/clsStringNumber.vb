@@ -25,7 +25,7 @@ Class clsStringNumber
     Friend Shared Sub InitSharedVars()
         ' Holds 10^0 to 10^9 in ascending order, which the BinarySearch on it needs.
         If mlng10pow Is Nothing Then
-            mlng10pow = CType(Array.CreateInstance(GetType(Long), 10), Long())
+            mlng10pow = New Long(9) {}
             mlng10pow(0) = 1
             For i As Integer = 1 To 9
                 mlng10pow(i) = mlng10pow(i - 1) * 10

@@ -487,7 +487,7 @@ Partial Friend Class clsmtCalc
 		System.Console.WriteLine("? or help   : Show Command.")
 		'--------------------------
 
-		Dim i1 As System.ConsoleKeyInfo
+		Dim objKey As System.ConsoleKeyInfo
 
 		msResultFormat = ""
 		Dim objResult As New clsStringNumber
@@ -556,8 +556,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("")
 				System.Console.WriteLine("hit any key more....[ESC] or [q] exits help.(escape-key shadows "">""! ) ")
 				' In each help page, Q or Escape at a pause returns to the prompt.
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -570,8 +570,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("save on/off")
 				System.Console.WriteLine("              : save some application's data to mtCalc.ini")
 				System.Console.WriteLine("                more help, see ""? save"" or ""help save"" command.")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -588,8 +588,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("     ! first 22 characteres are used to distinguish number-modes( ")
 				System.Console.WriteLine("      (There, alphabets a-f/A-F are treated as hex-number).")
 				System.Console.WriteLine("")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -603,8 +603,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("v1/v2/v                             : parser v1Mode/V2Mode/show current mode.")
 				System.Console.WriteLine("                                      v1Mode returns many mistakes result and ignores ")
 				System.Console.WriteLine("                                      almost mtCalc's function, variable/function resigter etc. ")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -618,8 +618,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("    >                          with arguments 1,2,3 . ")
 				System.Console.WriteLine("more help, see ""help variable"" or ""help function"" or ""? f"" . ")
 				System.Console.WriteLine("")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -630,8 +630,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("    number_( ....  number_)  => OK. (_number ....  )_number  => OK   ")
 				System.Console.WriteLine("    number is only a disit. &hXX and 0xXX format are NG.  ")
 				System.Console.WriteLine("")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -665,8 +665,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("        variable  = new-value ")
 				System.Console.WriteLine("    They can be reffered from all functions or input line, it is ")
 				System.Console.WriteLine("    global. ")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -677,8 +677,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("    The right value can includes other variables, functions, operators etc. ")
 				System.Console.WriteLine("")
 
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -691,8 +691,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("        functionname( variable1, variable2, variable3, ... ) =  new-value")
 				System.Console.WriteLine("")
 
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -702,8 +702,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("")
 				System.Console.WriteLine("    To discribe one more arguments, use "", ""( space "" "" after "","" needed).  ")
 				System.Console.WriteLine("        func( A, B, C, ... ) = value ")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -711,8 +711,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("    when you register a funtion, right value are not evaluated at all, ")
 				System.Console.WriteLine("    only at the time of calling the function, right value is evaluated. ")
 				System.Console.WriteLine("    Though function names are same, If args count are not same count, ")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -727,8 +727,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("   mode on the existance of  "", "" separator. ")
 				System.Console.WriteLine("")
 
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 				System.Console.WriteLine("   Its switching serator-mode is done only when called a function. ")
@@ -737,8 +737,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("   number are allowed as the arguments. ")
 				System.Console.WriteLine("")
 
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -747,8 +747,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("     the value of local variable in only the function scope is used. ")
 				System.Console.WriteLine("     Then no warning message is displayed. So be cafeful.( Ordinal ")
 				System.Console.WriteLine("     major compilers, VB etc shows warning. but mtCalc vomits no ")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -756,8 +756,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("     warning messages in almost warning cases! Borthering mass")
 				System.Console.WriteLine("     messages is unlikely to me. ) ")
 				System.Console.WriteLine("")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -768,8 +768,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("     On more than 2 functions which has same name but ")
 				System.Console.WriteLine("     and one has one arumgent and other has more than 2 ")
 				System.Console.WriteLine("     arguments, you should distinguish the these function ")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -779,8 +779,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("     with-comma-number,and a function with one argument is ")
 				System.Console.WriteLine("     resigered, the function call is treated as calling ")
 				System.Console.WriteLine("     one-argument function.")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -789,8 +789,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("     function name and start-bracket. If puts, mtCalc stops with the error ")
 				System.Console.WriteLine("     message.")
 				System.Console.WriteLine("")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -801,8 +801,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("    Maybe eternal function each-other reffering is enabled, but the ")
 				System.Console.WriteLine("   block check is not done, please avoid it. ")
 				System.Console.WriteLine("    ")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -823,8 +823,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("    num1 ^/** num2 ( pow( num1, num2 )) doesn't support state when num2 < 0, ")
 				System.Console.WriteLine("    pow returns with the assumption as num2 = 1 when num2 <0. ")
 				System.Console.WriteLine("")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -849,8 +849,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("              :  saves variables/functions/both to mtCalc.ini. ")
 				System.Console.WriteLine("load a/v/f/all/variable/variables/function/functions")
 				System.Console.WriteLine("                 load. ")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -862,8 +862,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("                 set maximum length in mtCal.ini. ")
 				System.Console.WriteLine("save tab      :  shows current space count  that tab character is(unused). ")
 				System.Console.WriteLine("save tab num  :  set space count  that tab character is. ")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -873,8 +873,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("                 all variables are saved to the ini file. ")
 				System.Console.WriteLine("save resultvalue on/off ")
 				System.Console.WriteLine("             :  switches on/off . ")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -887,8 +887,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("    any string from """" to """", it is treated as 1 line, though they are muti-lined.")
 				System.Console.WriteLine("   So wnen key's value has mutiple lines, and you want to treat it as comment line, ")
 				System.Console.WriteLine("   it is done by only adding ""rem"" at the line-start possion of key. ")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -898,8 +898,8 @@ Partial Friend Class clsmtCalc
 				System.Console.WriteLine("At application default, no write operations to mtCalc.ini is executed. ")
 				System.Console.WriteLine("If you want to use these functions, use ""save on"" command. ")
 				System.Console.WriteLine("To disable these, use ""save off"". ")
-				i1 = System.Console.ReadKey(False)
-				If i1.Key = ConsoleKey.Q Or i1.Key = ConsoleKey.Escape Then
+				objKey = System.Console.ReadKey(False)
+				If objKey.Key = ConsoleKey.Q Or objKey.Key = ConsoleKey.Escape Then
 					Continue Do
 				End If
 
@@ -3266,9 +3266,8 @@ Partial Friend Class clsmtCalc
 			bVars = True
 		End If
 
-		' INI_SEC_FUNCTION reads "functions", so this test accepts "save functions".
 		If sWords(1) = "a" Or sWords(1) = "all" _
-							Or sWords(1) = "f" Or sWords(1) = "function" Or sWords(1) = INI_SEC_FUNCTION Then
+							Or sWords(1) = "f" Or sWords(1) = "function" Or sWords(1) = "functions" Then
 			bFuncs = True
 		End If
 
@@ -3403,7 +3402,7 @@ Partial Friend Class clsmtCalc
 		End If
 
 		If sWords(1) = "a" Or sWords(1) = "all" _
-							Or sWords(1) = "f" Or sWords(1) = "function" Or sWords(1) = INI_SEC_FUNCTION Then
+							Or sWords(1) = "f" Or sWords(1) = "function" Or sWords(1) = "functions" Then
 			bFuncs = True
 		End If
 		If bVars = False And bFuncs = False Then
