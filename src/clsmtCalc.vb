@@ -2933,7 +2933,7 @@ Partial Friend Class clsmtCalc
 	''' </summary>
 	Private Sub GetEndBracketPosWithNum_GetNumberedEndBrackets(ByRef sNum As String, nPosStartBracket As Integer, ByRef sEndBrackets() As String)
 		Dim cEndBracket As Char = GetEndBracketPosWithNum_GetEndBracketSymbol(nPosStartBracket)
-		sEndBrackets = New String(2) {}
+		sEndBrackets = New String(1) {}
 		sEndBrackets(0) = sNum & "_" & cEndBracket
 		sEndBrackets(1) = cEndBracket & "_" & sNum
 	End Sub
