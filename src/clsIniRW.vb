@@ -296,8 +296,8 @@ Class clsIniRW
                     sLine = sr.ReadLine
                 End While
             Else
-                ' lstKeys must be in ascending CompareTo order for this merge. nKeyNo counts how many
-                ' of them have been written.
+                ' lstKeys must be in ascending CompareTo order for this merge. nKeyNo counts how
+                ' many of them have been written.
                 Dim nKeyNo As Integer = 0
                 sLine = sr.ReadLine
                 Dim sLineTrim As String
@@ -1123,8 +1123,8 @@ Class clsIniRW
                 If nPosMLComment >= 0 Then
                     ' Keeps a comment that followed the closing quote of the old multi-line value.
                     ' Example: the new line ab="x" is 6 long, and the closing line <tab><tab>yz"
-                    ' ;c gives nPosTopBlank 0 and comment column 7. That is 7 - 6 + 1 = 2 spaces, giving
-                    ' ab="x"  ;c. When nNewLength reaches the column, the gap is
+                    ' ;c gives nPosTopBlank 0 and comment column 7. That is 7 - 6 + 1 = 2
+                    ' spaces, giving ab="x"  ;c. When nNewLength reaches the column, the gap is
                     ' GetTabSpaceStr(TabStringCount), which is one space with the value 6.
                     Dim sMultiLineTopBlank As String
                     Dim nPosTopBlank As Integer
