@@ -2337,7 +2337,7 @@ Partial Friend Class clsmtCalc
 		nPosOpeEqual = msLine.IndexOfAny("(){}[]-+*/m^!", rngNameTrim.nSta, rngNameTrim.Length)
 		If nPosOpeEqual >= 0 Then
 			If msLine.Chars(nPosOpeEqual) <> "("c AndAlso msLine.Chars(nPosOpeEqual) <> "{"c AndAlso msLine.Chars(nPosOpeEqual) <> "["c Then
-				System.Console.WriteLine("Cant use operator ""-+*/m^!"" Or bracket ""{}[]"" In func/varriable name. > {0} ", msLine.Substring(nPosOpeEqual))
+				System.Console.WriteLine("Cant use operator ""-+*/m^!"" Or bracket ""{{}}[]"" In func/varriable name. > {0} ", msLine.Substring(nPosOpeEqual))
 				Return True
 			End If
 

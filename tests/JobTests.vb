@@ -48,13 +48,14 @@ Public Class JobTests
 
     <Fact>
     Public Sub Variables()
-        Dim r() As String = New clsMtCalcRun().Run("x = 3", "x*2", "x = 4", "__result", "x =", "x", "q")
+        Dim r() As String = New clsMtCalcRun().Run("x = 3", "x*2", "x = 4", "__result", "x =", "x", "sum = 1", "2+2", "q")
         Assert.Equal("Constant variable ""x"" is registered. value is 3.", r(1))
         Assert.Equal("6", r(2))
         Assert.Equal("Constant variable ""x"" Is updated to new value. value is from 3 to 4.", r(3))
         Assert.Equal("6", r(4))
         Assert.Equal("Constant variable ""x"" Is UN-resigered. value was 4.", r(5))
         Assert.Equal("Unrecognized number. > x", r(6))
+        Assert.Equal({"Cant use operator ""-+*/m^!"" Or bracket ""{}[]"" In func/varriable name. > m = 1", "4"}, r.Skip(7).Take(2))
     End Sub
 
     <Fact>
